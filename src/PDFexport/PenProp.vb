@@ -1,0 +1,97 @@
+Imports System.Drawing
+
+Namespace PDFexport
+  Partial Public Class PenProp
+    Private ReadOnly doc As PdfDoc
+    Private _stroke As Double
+    Private _color As Color
+    Private _penStyle As Integer
+    Private _fillStyle As Integer
+    Private _reg_pen As PenProp
+
+    Public Property color() As Color
+      Get
+        Contract.Instance.State = ContractState.Active
+        Return _color
+      End Get
+      Set(ByVal value As Color)
+        Contract.Instance.State = ContractState.Active
+        _color = value
+        ' Clears the cached registration so the next lookup uses the new colour.
+        _reg_pen = Nothing
+      End Set
+    End Property
+
+    Public Property stroke() As Double
+      Get
+        Contract.Instance.State = ContractState.Active
+        Return _stroke
+      End Get
+      Set(ByVal aKod As Double)
+        Contract.Instance.State = ContractState.Active
+        _stroke = aKod
+        _reg_pen = Nothing
+      End Set
+    End Property
+
+    Public Property strokeMm() As Double
+      Get
+        Contract.Instance.State = ContractState.Active
+        Return Me._stroke * 0.35277777777777775
+      End Get
+      Set(ByVal aKod As Double)
+        Contract.Instance.State = ContractState.Active
+        ' Setting through stroke also clears the cache. For example, 1 mm becomes about 2.835 pt.
+        stroke = aKod * 2.8346456692913384
+      End Set
+    End Property
+
+    Public Property fillStyle() As Integer
+      Get
+        Contract.Instance.State = ContractState.Active
+        Return Me._fillStyle
+      End Get
+      Set(ByVal value As Integer)
+        Contract.Instance.State = ContractState.Active
+        Me._fillStyle = value
+        Me._reg_pen = Nothing
+      End Set
+    End Property
+
+    Public Property penStyle() As Integer
+      Get
+        Contract.Instance.State = ContractState.Active
+        Return Me._penStyle
+      End Get
+      Set(ByVal value As Integer)
+        Contract.Instance.State = ContractState.Active
+        Me._penStyle = value
+        Me._reg_pen = Nothing
+      End Set
+    End Property
+
+
+    Friend Function GetPenProp_Registered() As PenProp
+      Contract.Instance.State = ContractState.Active
+
+      If _reg_pen Is Nothing Then
+        ' The stroke is rounded to three decimals and alpha is ignored. Pens matching on these
+        ' fields share one entry.
+        Dim pid As String = _stroke.ToString("F3") & ";" & _
+            _color.R & "-" & _color.G & "-" & _color.B & ";" & _penStyle & "-" & _fillStyle
+
+        ' A missing key gives Nothing, which leads to a new pen being created and stored below.
+        _reg_pen = CType(doc.PenPropHash(pid), PenProp)
+
+        If _reg_pen Is Nothing Then
+          _reg_pen = New PenProp(doc, _stroke, _color, _penStyle, _fillStyle)
+          ' The self-reference lets later calls return the pen at once. Setters here do not reject
+          ' changes to a registered pen.
+          _reg_pen._reg_pen = _reg_pen
+          doc.PenPropHash.Add(pid, _reg_pen)
+        End If
+      End If
+      Return _reg_pen
+    End Function
+  End Class
+End Namespace

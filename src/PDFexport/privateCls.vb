@@ -1,0 +1,45 @@
+Imports PDFexport
+Imports System.Drawing
+Imports System.IO
+
+Namespace PDFexport
+
+Public Class fntCharMetrics
+    Friend nCode As Integer
+    Friend nWidth As Single
+    Friend sName As String
+    Friend nBLLX As Single
+    Friend nBLLY As Single
+    Friend nBURX As Single
+    Friend nBURY As Single
+    Friend arrLigs As ArrayList
+End Class
+
+Public Class DocImage
+    Inherits DocObj
+
+    Private ReadOnly fileName As String
+    Friend imageData As ImageData
+
+    Protected Friend Overrides Sub OnAdded()
+        ' One ImageData per file name per document, so repeated placements reuse it.
+        imageData = CType(CurrentDoc.imageCache(fileName), ImageData)
+        If (imageData Is Nothing) Then
+            ' First placement of this file loads it and caches it under the same name.
+            imageData = New ImageData(fileName)
+            CurrentDoc.imageCache.Add(fileName, imageData)
+        End If
+    End Sub
+End Class
+
+Public Class ImageData
+
+    Private ReadOnly fileName As String
+
+    Friend ReadOnly image As Image
+    Friend ReadOnly fiImage As FileInfo
+    Friend xyz As Integer
+
+End Class
+
+End Namespace
