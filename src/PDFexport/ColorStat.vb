@@ -19,6 +19,14 @@ Namespace PDFexport
 #End Region
 
 #Region "Methods"
+    Public Sub New(ByVal fontDef As FontDef, ByVal turk As Double, ByVal color As Color)
+      Contract.Instance.State = ContractState.Active
+      Me._fontDef = fontDef
+      Me.stroke = turk
+      Me._color = color
+      Me._useFill = True
+    End Sub
+
     Public Property UseStroke() As Boolean
       Get
         Contract.Instance.State = ContractState.Active

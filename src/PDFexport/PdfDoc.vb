@@ -14,6 +14,19 @@ Namespace PDFexport
 
     Public Creator As String
     Public Producer As String
+    Public PageLayout As PageLayout
+    Public PageMode As PageMode
+
+    Public Sub New()
+      Contract.Instance.State = ContractState.Active
+      Me.Fonter = New Fonter
+      Me.FontDefs = New Hashtable
+      Me.ColorStatHash = New Hashtable
+      Me.PenPropHash = New Hashtable
+      Me.Cache = New Hashtable
+      Me.Pages = New ArrayList
+      Me.Objects = New Hashtable
+    End Sub
 
     Friend ReadOnly Property FontDefCollection() As IEnumerable
       Get

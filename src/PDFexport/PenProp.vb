@@ -9,6 +9,15 @@ Namespace PDFexport
     Private _fillStyle As Integer
     Private _reg_pen As PenProp
 
+    Public Sub New(ByVal doc As PdfDoc, ByVal stroke As Double, ByVal color As Color, ByVal penStyle As Integer, ByVal fillStyle As Integer)
+      Contract.Instance.State = ContractState.Active
+      Me.doc = doc
+      Me._stroke = stroke
+      Me._color = color
+      Me._penStyle = penStyle
+      Me._fillStyle = fillStyle
+    End Sub
+
     Public Property color() As Color
       Get
         Contract.Instance.State = ContractState.Active

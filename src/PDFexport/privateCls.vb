@@ -21,13 +21,17 @@ Public Class DocImage
     Private ReadOnly fileName As String
     Friend imageData As ImageData
 
+    Public Sub New(ByVal fileName As String)
+        Me.fileName = fileName
+    End Sub
+
     Protected Friend Overrides Sub OnAdded()
         ' One ImageData per file name per document, so repeated placements reuse it.
-        imageData = CType(CurrentDoc.imageCache(fileName), ImageData)
+        imageData = CType(CurrentDoc.Cache(fileName), ImageData)
         If (imageData Is Nothing) Then
             ' First placement of this file loads it and caches it under the same name.
             imageData = New ImageData(fileName)
-            CurrentDoc.imageCache.Add(fileName, imageData)
+            CurrentDoc.Cache.Add(fileName, imageData)
         End If
     End Sub
 End Class
@@ -38,7 +42,13 @@ Public Class ImageData
 
     Friend ReadOnly image As Image
     Friend ReadOnly fiImage As FileInfo
-    Friend xyz As Integer
+    Friend xyz As Integer ' object number of the image XObject in the written file
+
+    Public Sub New(ByVal fileName As String)
+        Me.fileName = fileName
+        Me.image = Image.FromFile(fileName)
+        Me.fiImage = New FileInfo(fileName)
+    End Sub
 
 End Class
 

@@ -48,15 +48,15 @@ Partial Public Class Export
         Dim blnSpace As Boolean
         Try
             blnSpace = False
-            headerCount = GetHeaderCount()
+            headerCount = ReadFieldNames()
             For intIndex = 0 To headerCount - 1
                 If blnSpace = False Then
-                    blnSpace = InStr(astrHeaders(intIndex), " ", CompareMethod.Binary) > 0
+                    blnSpace = InStr(fieldNames(intIndex), " ", CompareMethod.Binary) > 0
                 End If
             Next
 
             If blnSpace = True Then
-                inputFile = CurrentDirectory & ExportConstants.renamedInput
+                inputFile = ac & ExportConstants.renamedInput
                 Dim strFileContent As String
                 strFileContent = New String(" "c, CInt(FileLen(inputFileName)))
                 Dim intFreefile As Integer
@@ -65,13 +65,13 @@ Partial Public Class Export
                 FileGet(intFreefile, strFileContent)
                 FileClose(intFreefile)
                 For intIndex = 0 To headerCount - 1
-                    If InStr(astrHeaders(intIndex), " ") > 0 Then
+                    If InStr(fieldNames(intIndex), " ") > 0 Then
                         strFileContent = _
                             Replace(strFileContent, _
-                            astrHeaders(intIndex), Replace(astrHeaders(intIndex), " ", "_"))
+                            fieldNames(intIndex), Replace(fieldNames(intIndex), " ", "_"))
                     End If
-                    astrHeaders(intIndex) = _
-                        Replace(astrHeaders(intIndex), " ", "_")
+                    fieldNames(intIndex) = _
+                        Replace(fieldNames(intIndex), " ", "_")
                 Next
 
                 Try
@@ -94,31 +94,31 @@ Partial Public Class Export
             For intIndex = 1 To headerCount
                 aint2Items(intIndex, 1) = Replace( _
                                           Replace(Replace(Replace(Replace(Replace(Replace(Replace( _
-                                          astrHeaders(intIndex - 1), "$", ""), "?", ""), "#", ""), _
+                                          fieldNames(intIndex - 1), "$", ""), "?", ""), "#", ""), _
                                           "'", ""), "-", "_"), " ", "_"), ".", "_"), "&", ExportConstants.ampersand)
 
-                aint2Items(intIndex, 4) = astrHeaders(intIndex - 1) & "$"
+                aint2Items(intIndex, 4) = fieldNames(intIndex - 1) & "$"
             Next
 
         Catch ex As Exception
 
-            If throwErrors = True Then Throw New ExportToPDFException(ex.Message)
+            If throwExceptions = True Then Throw New ExportToPDFException(ex.Message)
             MessageBox.Show(ex.Message, ExportConstants.errCreateTable, MessageBoxButtons.OK, MessageBoxIcon.Error)
             OleDBCreateTable = False
             Exit Function
         End Try
 
         Try
-            If New FileInfo(CurrentDirectory & ExportConstants.mdbdbb).Exists Then
+            If New FileInfo(ac & ExportConstants.mdbdbb).Exists Then
                 Try
-                    Kill(CurrentDirectory & ExportConstants.mdb)
+                    Kill(ac & ExportConstants.mdb)
                 Catch exp0 As Exception
                 End Try
             End If
 
-            Dim dbB As New FileInfo(AppDirectory & ExportConstants.Zet)
+            Dim dbB As New FileInfo(ab & ExportConstants.Zet)
             If dbB.Exists = False Then
-                If throwErrors = True Then
+                If throwExceptions = True Then
                     Throw New ExportToPDFException(ExportConstants.nomdb)
                 Else
                     MessageBox.Show(ExportConstants.nomdbMessage, ExportConstants.errB, MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -126,9 +126,9 @@ Partial Public Class Export
                     Exit Function
                 End If
             End If
-            dbB.CopyTo((CurrentDirectory & ExportConstants.mdbdb), True)
+            dbB.CopyTo((ac & ExportConstants.mdbdb), True)
         Catch exp As Exception
-            If throwErrors = True Then
+            If throwExceptions = True Then
                 Throw New ExportToPDFException(exp.Message)
             Else
                 MessageBox.Show(exp.Message, ExportConstants.errCopyDBF, MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -177,7 +177,7 @@ Partial Public Class Export
             Next
             cnMDB.Close()
         Catch ex As Exception
-            If throwErrors = True Then Throw New ExportToPDFException(ex.Message)
+            If throwExceptions = True Then Throw New ExportToPDFException(ex.Message)
             If InStr(UCase(ex.Message), ExportConstants.err, CompareMethod.Binary) > 0 Then
                 MessageBox.Show(UCase(ex.Message) & ExportConstants.supported500, ExportConstants.errNoTable, MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Else
@@ -191,7 +191,7 @@ Partial Public Class Export
             Exit Function
         End Try
 
-        strCatch = ExportConstants.den & CurrentDirectory & ExportConstants.denEnd
+        strCatch = ExportConstants.den & ac & ExportConstants.denEnd
         cnNew = New OleDbConnection(strCatch)
         cnMDB = New OleDbConnection(StRingNM)
 
@@ -215,7 +215,7 @@ Partial Public Class Export
                     For intIndex2 = 1 To aint2Items(intIndex, 2)
                         strTableName = aint2Items(intIndex, 4)
                         Try
-                            cmdExport = New OleDbCommand(ExportConstants.selectA & strTableName & "A" & intIndex2 & ":" & ColumnLetters(256) & intIndex2 & "]", cnMDB)
+                            cmdExport = New OleDbCommand(ExportConstants.selectA & strTableName & "A" & intIndex2 & ":" & ColumnLetter(256) & intIndex2 & "]", cnMDB)
                             drExport = cmdExport.ExecuteReader
                             adoHeaders(intIndex2) = ""
                             abool(intIndex2) = False
@@ -233,7 +233,7 @@ Partial Public Class Export
                                 ElseIf drExport.IsDBNull(intIndex3) = True Then
                                     strValue = ""
                                 Else
-                                    intType = GetDataType(Mid(drExport.GetDataTypeName(intIndex3), 8))
+                                    intType = GetTypeCategory(Mid(drExport.GetDataTypeName(intIndex3), 8))
                                     If intType < 2 Then
                                         strValue = Replace(Replace(Replace(drExport.GetValue(intIndex3), Chr(146), "'"), Chr(180), "'"), Chr(150), "-")
                                         strValue = Replace(strValue, "'", ExportConstants.apostropheReplacement)
@@ -268,7 +268,7 @@ Partial Public Class Export
                                 If strValue = "" Then
                                     adobField(intIndex3) = "F" & intIndex3 + 1
                                 Else
-                                    adobField(intIndex3) = Trimmer(strValue.ToString)
+                                    adobField(intIndex3) = ToValidName(strValue.ToString)
                                     For intCount = 0 To aint2Items(intIndex, 3) - 1
                                         If (Not intCount = intIndex3) And adobField(intCount) = adobField(intIndex3) Then
                                             adobField(intIndex3) = adobField(intIndex3) & "_F" & intIndex3 + 1
@@ -340,7 +340,7 @@ Partial Public Class Export
                     objDB.Cancel()
                 Catch exp4 As OleDbException
                     Try
-                        blMemo = True
+                        w = True
 
                         strSW = ExportConstants.createA2 & aint2Items(intIndex, 1) & " ("
 

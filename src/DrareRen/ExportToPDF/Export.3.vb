@@ -9,7 +9,7 @@ Partial Public Class Export
     ''' Shared, so the choice between throwing and showing a message box applies to every Export
     ''' instance.
     ''' </summary>
-    Private Shared throwExceptions As Boolean
+    Public Shared throwExceptions As Boolean
 
     Private sourceTable As DataTable
 

@@ -18,8 +18,8 @@ Partial Public Class Export
     Private Function ConvertRichToTextString() As Boolean
 
         ' Three stages run in order (extract text, copy template, fill table), each with its own
-        ' Try. Any failure ends the function with False, or raises ExportToPDFException when j is
-        ' set, so later stages never run on a bad earlier result.
+        ' Try. Any failure ends the function with False, or raises ExportToPDFException when
+        ' throwExceptions is set, so later stages never run on a bad earlier result.
         Dim nFreeFile As Integer = 0
         Dim nFileSize As Long
         Dim nPos As Long
@@ -44,7 +44,7 @@ Partial Public Class Export
             'Get file size
             nFileSize = FileLen(Me.inputFileName)
             If nFileSize = 0 Then
-                If j Then
+                If throwExceptions Then
                     Throw New ExportToPDFException(Me.inputFileName + Utils.strErr13)
                 Else
                     MessageBox.Show(Me.inputFileName + Utils.strErr14, Utils.ksWarning, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -172,7 +172,7 @@ Partial Public Class Export
             sInStrings = Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(Replace(wideStr, vbCr, ""), Chr(150), "-"), Chr(183) + Chr(240), "*"), Chr(133), Utils.strConst26), Chr(160), ""), Utils.strConst27, ""), Chr(151), "-"), Chr(147), Chr(34)), Chr(148), Chr(34))
 
         Catch ex As Exception
-            If j Then
+            If throwExceptions Then
                 Throw New ExportToPDFException(ex.Message)
             Else
                 MessageBox.Show(ex.Message, Utils.strErrCaption7)
@@ -196,7 +196,7 @@ Partial Public Class Export
             ' Without the template, no database can be created, so processing stops before any
             ' connection is opened.
             If Not oFileTemplate.Exists Then
-                If j Then
+                If throwExceptions Then
                     Throw New ExportToPDFException(Utils.strErr15)
                 Else
                     MessageBox.Show(Utils.strErr16, Utils.strErrCaption1, MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -207,7 +207,7 @@ Partial Public Class Export
             'Create temporary Access file
             oFileTemplate.CopyTo(Me.ac + Utils.strConst22, True)
         Catch ex As Exception
-            If j Then
+            If throwExceptions Then
                 Throw New ExportToPDFException(ex.Message)
             Else
                 MessageBox.Show(ex.Message, Utils.strErrCaption2)
@@ -233,7 +233,7 @@ Partial Public Class Export
 
             Catch ex As Exception
                 oConn.Close()
-                If j Then
+                If throwExceptions Then
                     Throw New ExportToPDFException(ex.Message)
                 Else
                     MessageBox.Show(ex.Message, Utils.strErrCaption3)
@@ -289,7 +289,7 @@ Partial Public Class Export
 
                     Catch ex As Exception
                         oConn.Close()
-                        If j Then
+                        If throwExceptions Then
                             Throw New ExportToPDFException(ex.Message)
                         Else
                             MessageBox.Show(ex.Message, Utils.strErrCaption4)
@@ -328,7 +328,7 @@ Partial Public Class Export
 
                         Catch ex As Exception
                             oConn.Close()
-                            If j Then
+                            If throwExceptions Then
                                 Throw New ExportToPDFException(ex.Message)
                             Else
                                 MessageBox.Show(ex.Message, Utils.strErrCaption5)
@@ -346,7 +346,7 @@ Partial Public Class Export
 
             oConn.Close()
         Catch ex As Exception
-            If j Then
+            If throwExceptions Then
                 Throw New ExportToPDFException(ex.Message)
             Else
                 MessageBox.Show(ex.Message, Utils.strErrCaption6)

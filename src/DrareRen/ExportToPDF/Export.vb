@@ -10,9 +10,68 @@ Partial Public Class Export
     Private t As Font
     Private w As Boolean
     Private ac As String
+    Private headerCount As Integer
 #End Region
 
+#Region "Settings"
+    Public Property SourceType As SourceTypes
+    ''' <summary>The Txt, Csv, Excel, Access or Word file to read.</summary>
+    Public Property inputFileName As String
+    ''' <summary>The separator of a Txt or Csv file; tab and comma when empty.</summary>
+    Public Property DataSeparatorChar As String
+    Public Property DataSourceTable As DataTable
+    Public Property XlsConvertMode As XlsConvertModes
+    Public Property allowExcelHeaders As Boolean
+    ''' <summary>The worksheet of an Excel file, or the table of an Access file.</summary>
+    Public Property SourceTableSheetName As String
+    ''' <summary>The longest row that a paragraph of a Word file gives; longer ones are split.</summary>
+    Public Property WordNumberCharsInString As Integer = 255
+#End Region
+
+    ''' <summary>
+    ''' SourceTable.xls is written in the current directory; its template is read from the
+    ''' assembly's folder.
+    ''' </summary>
+    Public Sub New()
+        Me.ac = Environment.CurrentDirectory & Path.DirectorySeparatorChar
+        Me.ab = Path.GetDirectoryName(GetType(Export).Assembly.Location) & Path.DirectorySeparatorChar
+    End Sub
+
 #Region "Methods"
+    ''' <summary>
+    ''' Loads the source and writes every row of it, in its columns, as a PDF of A4 pages.
+    ''' </summary>
+    ''' <returns>True when the file was written; False when the source gave no columns.</returns>
+    Public Function ExportToPDF(ByVal pdfFileName As String) As Boolean
+        Me.m = New DataTable
+        Me.LoadSourceTable()
+        If Me.m.Columns.Count = 0 Then Return False
+
+        Const pageWidth As Double = 595, pageHeight As Double = 842, margin As Double = 36
+        Dim doc As New PDFexport.PdfDoc
+        Dim style As New PDFexport.ColorStat(New PDFexport.FontDef(doc, "Courier"), 9, Color.Black)
+        Dim pen As New PDFexport.PenProp(doc, 0.25, Color.Gray, 0, 0)
+        ' Courier's characters are all 0.6 of its size wide; one space parts the columns.
+        Dim cellChars As Integer = Math.Max(1, Int((pageWidth - 2 * margin) / (0.6 * style.turk) / Me.m.Columns.Count) - 1)
+        Dim page As PDFexport.Page = Nothing
+        Dim y As Double
+        For Each row As DataRow In Me.m.Rows
+            If page Is Nothing OrElse y - style.strokL < margin Then
+                page = New PDFexport.Page(doc, pageWidth, pageHeight)
+                y = pageHeight - margin
+            End If
+            y -= style.strokL
+            Dim line As String = ""
+            For Each cell As Object In row.ItemArray
+                line &= Mid(cell.ToString(), 1, cellChars).PadRight(cellChars + 1)
+            Next
+            page.Add(New PDFexport.DocText With {.ColorStat = style, .Text = line.TrimEnd(), .X1 = margin, .Y1 = y + style.turk / 2})
+            page.Add(New PDFexport.DocLine With {.PenProp = pen, .X1 = margin, .Y1 = y, .X2 = pageWidth - margin, .Y2 = y})
+        Next
+        doc.CreatePDF(pdfFileName)
+        Return True
+    End Function
+
     ''' <summary>Loading source data in source table.</summary>
     Private Sub LoadSourceTable()
         LicenseModule.Current.ExportPriority = ExportPriorities.Normal
@@ -47,9 +106,9 @@ Partial Public Class Export
 
                     '//data table
                     If Me.DataSourceTable Is Nothing Then
-                        ' The shared flag j decides, for every instance, whether a failure throws
+                        ' The shared flag throwExceptions decides, for every instance, whether a failure throws
                         ' or shows a message box.
-                        If j Then
+                        If throwExceptions Then
                             Throw New ExportToPDFException(Constants.strDataTableIsNothing)
                         Else
                             MessageBox.Show(Constants.strDataTableIsNothing, Constants.strExportToPDFToolkitInformation, MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -77,9 +136,9 @@ Partial Public Class Export
                         '//reading excel spreadsheet
                         Me.w = False
 
-                        If Me.LoadExcelFileAsSourceTable() = False Then
+                        If Me.OleDBCreateTable() = False Then
 
-                            If j Then
+                            If throwExceptions Then
                                 Throw New ExportToPDFException(Constants.strUnableToConverExcelFileIntoSourceTableXls)
                             Else
                                 MessageBox.Show(Constants.strUnableToConverExcelFileIntoSourceTableXls, Constants.strExportToPDFToolkitError, MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -130,9 +189,9 @@ Partial Public Class Export
                     con.Close()
                 Case SourceTypes.Word
 
-                    If Me.LoadWordFileAsSourceTable() = False Then
+                    If Me.ConvertRichToTextString() = False Then
 
-                        If j Then
+                        If throwExceptions Then
                             Throw New ExportToPDFException(Constants.strUnableToConverWordFileIntoSourceTable)
                         Else
                             MessageBox.Show(Constants.strUnableToConverWordFileIntoSourceTable, Constants.strExportToPDFToolkitError, MessageBoxButtons.OK, MessageBoxIcon.Error)
