@@ -23,7 +23,8 @@ Public Class DocRect
 End Class
 
 ''' <summary>
-''' A line of text; ColorStat is its style, and its corner turns the text.
+''' A line of text; ColorStat is its style, and its corner turns the text, in degrees
+''' counterclockwise.
 ''' </summary>
 Public Class DocText
     Inherits DocObj

@@ -53,10 +53,10 @@ Partial Public Class Export
         Dim pen As New PDFexport.PenProp(doc, 0.25, Color.Gray, 0, 0)
         ' Courier's characters are all 0.6 of its size wide; one space parts the columns.
         Dim cellChars As Integer = Math.Max(1, Int((pageWidth - 2 * margin) / (0.6 * style.turk) / Me.m.Columns.Count) - 1)
-        Dim page As PDFexport.Page = Nothing
-        Dim y As Double
+        Dim page As New PDFexport.Page(doc, pageWidth, pageHeight)
+        Dim y As Double = pageHeight - margin
         For Each row As DataRow In Me.m.Rows
-            If page Is Nothing OrElse y - style.strokL < margin Then
+            If y - style.strokL < margin Then
                 page = New PDFexport.Page(doc, pageWidth, pageHeight)
                 y = pageHeight - margin
             End If
