@@ -15,11 +15,15 @@ Module Example
             .SourceType = CType([Enum].Parse(GetType(SourceTypes), args(0), True), SourceTypes),
             .inputFileName = args(1)}
         If args.Length > 3 Then source.DataSeparatorChar = args(3)
-        If source.ExportToPDF(args(2)) Then
-            Console.WriteLine("Wrote " & args(2))
-            Return 0
-        End If
-        Console.WriteLine("Nothing written: " & args(1) & " could not be loaded.")
+        Try
+            If source.ExportToPDF(args(2)) Then
+                Console.WriteLine("Wrote " & args(2))
+                Return 0
+            End If
+            Console.WriteLine("Nothing written: " & args(1) & " has no rows.")
+        Catch ex As ExportToPDFException
+            Console.WriteLine("Nothing written: " & ex.Message)
+        End Try
         Return 1
     End Function
 End Module

@@ -30,6 +30,20 @@ Public Class ExportTests
         AssertWordAt(words, "note", "381.6")
         AssertWordAt(words, "bolt", "36.")
         AssertWordAt(words, "4", "208.8")
+        ' The input is closed again: it opens with no sharing.
+        File.Open(input, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Close()
+    End Sub
+
+    <Fact>
+    Public Sub SeparatedText_ALaterLineWithMoreFieldsAddsAColumn()
+        Dim input As String = Path.Combine(NewFolder(), "in.csv")
+        File.WriteAllText(input, "a,b" & vbLf & "c,d,e" & vbLf & "f,g" & vbLf)
+
+        Dim words As String = WrittenWords(New Export With {.SourceType = SourceTypes.Csv, .inputFileName = input})
+
+        ' Three columns of 32 Courier characters, as in the test above.
+        AssertWordAt(words, "e", "381.6")
+        AssertWordAt(words, "f", "36.")
     End Sub
 
     <Fact>
@@ -51,11 +65,11 @@ Public Class ExportTests
     End Sub
 
     <Fact>
-    Public Sub DataTableSourceWithNoTable_WritesNothing()
+    Public Sub DataTableSourceWithNoTable_RaisesAndWritesNothing()
         Export.throwExceptions = True
         Dim pdf As String = Path.Combine(NewFolder(), "out.pdf")
 
-        Assert.False(New Export With {.SourceType = SourceTypes.DataTable}.ExportToPDF(pdf))
+        Assert.Throws(Of ExportToPDFException)(Function() New Export With {.SourceType = SourceTypes.DataTable}.ExportToPDF(pdf))
         Assert.False(File.Exists(pdf))
     End Sub
 End Class

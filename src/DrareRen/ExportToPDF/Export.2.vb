@@ -169,6 +169,7 @@ Partial Public Class Export
                         End If
                     Next
                     intIndex = intIndex + 1
+                    If intIndex > 254 Then Exit For
                 Next
 
                 adp.Dispose()
@@ -204,13 +205,14 @@ Partial Public Class Export
                 ReDim adobField(aint2Items(intIndex, 3))
                 ReDim abool(aint2Items(intIndex, 2))
 
-                If Not aint2Items(intIndex, 2) = 0 Then
+                ' A sheet with no rows has no header row to name its fields either.
+                If allowExcelHeaders = False Or aint2Items(intIndex, 2) = 0 Then
+                    For index = 0 To aint2Items(intIndex, 3) - 1
+                        adobField(index) = "F" & index + 1
+                    Next
+                End If
 
-                    If allowExcelHeaders = False Then
-                        For index = 0 To aint2Items(intIndex, 3) - 1
-                            adobField(index) = "F" & index + 1
-                        Next
-                    End If
+                If Not aint2Items(intIndex, 2) = 0 Then
 
                     For intIndex2 = 1 To aint2Items(intIndex, 2)
                         strTableName = aint2Items(intIndex, 4)
@@ -223,6 +225,7 @@ Partial Public Class Export
                         Catch ex As Exception
                             cnMDB.Close()
                             cnNew.Close()
+                            If throwExceptions = True Then Throw New ExportToPDFException(ex.Message)
                             OleDBCreateTable = False
                             Exit Function
                         End Try
@@ -427,6 +430,7 @@ Partial Public Class Export
         Catch exp5 As Exception
             cnMDB.Close()
             cnNew.Close()
+            If throwExceptions = True Then Throw New ExportToPDFException(exp5.Message)
             OleDBCreateTable = False
             Exit Function
         End Try

@@ -378,7 +378,7 @@ Partial Public Class Export
                 ' match position is kept.
                 pos = InStr(content, Mid(text, 9))
                 If pos > 0 Then
-                    If Mid(content, pos - 8, 1) = Literals.HeaderMarker Then
+                    If pos > 8 AndAlso Mid(content, pos - 8, 1) = Literals.HeaderMarker Then
                         pos = pos - 8
                     End If
                 End If
@@ -414,7 +414,8 @@ Partial Public Class Export
                     Do
                         pos = InStr(text, Literals.NameStart)
 
-                        If pos > 0 Then
+                        ' A NameStart that ends the text is the NameEnd of the last name.
+                        If pos > 0 And pos < Len(text) Then
                             endPos = InStr(Mid(text, pos + 1), Literals.NameEnd)
 
                             If endPos > 0 Then
@@ -436,6 +437,9 @@ Partial Public Class Export
 
                             End If
 
+                        Else
+                            ' No name follows: the last one was closed.
+                            Exit Do
                         End If
 
                         ' Names containing TypeToken are dropped: count shrinks and the same slot

@@ -305,7 +305,7 @@ Partial Public Class Export
                     ' say at 70. If that space lies before position 40, the part is cut hard at 80
                     ' instead. nCount then advances by the cut length.
                     Do
-                        If nCount - nLenString > nLen Then
+                        If nCount > nLen Then
                             Exit Do
                         End If
                         nLenString = WordNumberCharsInString

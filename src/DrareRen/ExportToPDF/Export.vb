@@ -151,24 +151,24 @@ Partial Public Class Export
                         End If
                     End If
 
-                    Dim con As New OleDb.OleDbConnection(strConnectionString)
-                    Dim da As New OleDb.OleDbDataAdapter
+                    Using con As New OleDb.OleDbConnection(strConnectionString)
+                        Dim da As New OleDb.OleDbDataAdapter
 
-                    con.Open()
+                        con.Open()
 
-                    ' Any "]" is removed from the name so that the closing bracket appended here
-                    ' is the one that ends the table name.
-                    Dim cmd As New OleDb.OleDbCommand(Constants.strSelectSqlPrefix & Replace(Me.SourceTableSheetName, "]", "") & "]", con)
-                    cmd.CommandType = CommandType.Text
-                    da.SelectCommand = cmd
-                    Me.m = New DataTable
-                    da.Fill(Me.m)
-                    con.Close()
+                        ' Any "]" is removed from the name so that the closing bracket appended here
+                        ' is the one that ends the table name.
+                        Dim cmd As New OleDb.OleDbCommand(Constants.strSelectSqlPrefix & Replace(Me.SourceTableSheetName, "]", "") & "]", con)
+                        cmd.CommandType = CommandType.Text
+                        da.SelectCommand = cmd
+                        Me.m = New DataTable
+                        da.Fill(Me.m)
+                    End Using
 
                     '//deleting source table temp file (if exists)
                     Try
-                        ' This runs after con.Close, so Jet no longer holds the file open. On the
-                        ' fast path no temp file exists and the error is ignored.
+                        ' This runs after the connection is closed, so Jet no longer holds the file
+                        ' open. On the fast path no temp file exists and the error is ignored.
                         Kill(sourceTableFileName)
                     Catch excp As Exception
 
@@ -176,17 +176,17 @@ Partial Public Class Export
                 Case SourceTypes.Access
                     '//access file
                     Dim strConnectionString As String = Constants.strAccessOleDBConnectionPrefix & Me.inputFileName
-                    Dim con As New OleDb.OleDbConnection(strConnectionString)
-                    Dim da As New OleDb.OleDbDataAdapter
+                    Using con As New OleDb.OleDbConnection(strConnectionString)
+                        Dim da As New OleDb.OleDbDataAdapter
 
-                    con.Open()
+                        con.Open()
 
-                    Dim cmd As New OleDb.OleDbCommand(Constants.strSelectSqlPrefix & Replace(Me.SourceTableSheetName, "]", "") & "]", con)
-                    cmd.CommandType = CommandType.Text
-                    da.SelectCommand = cmd
-                    Me.m = New DataTable
-                    da.Fill(Me.m)
-                    con.Close()
+                        Dim cmd As New OleDb.OleDbCommand(Constants.strSelectSqlPrefix & Replace(Me.SourceTableSheetName, "]", "") & "]", con)
+                        cmd.CommandType = CommandType.Text
+                        da.SelectCommand = cmd
+                        Me.m = New DataTable
+                        da.Fill(Me.m)
+                    End Using
                 Case SourceTypes.Word
 
                     If Me.ConvertRichToTextString() = False Then
@@ -202,19 +202,19 @@ Partial Public Class Export
 
                         '//oleDB path since the Word file was converted into SourceTable.xls file
                         Dim strConnectionString As String = Constants.strOleDBConnectionPrefix & sourceTableFileName
-                        Dim con As New OleDb.OleDbConnection(strConnectionString)
-                        Dim da As New OleDb.OleDbDataAdapter
+                        Using con As New OleDb.OleDbConnection(strConnectionString)
+                            Dim da As New OleDb.OleDbDataAdapter
 
-                        con.Open()
+                            con.Open()
 
-                        ' A converted Word file is always read with the same fixed command,
-                        ' whatever SourceTableSheetName holds.
-                        Dim cmd As New OleDb.OleDbCommand(Constants.strSelectSourceTableCommandText, con)
-                        cmd.CommandType = CommandType.Text
-                        da.SelectCommand = cmd
-                        Me.m = New DataTable
-                        da.Fill(Me.m)
-                        con.Close()
+                            ' A converted Word file is always read with the same fixed command,
+                            ' whatever SourceTableSheetName holds.
+                            Dim cmd As New OleDb.OleDbCommand(Constants.strSelectSourceTableCommandText, con)
+                            cmd.CommandType = CommandType.Text
+                            da.SelectCommand = cmd
+                            Me.m = New DataTable
+                            da.Fill(Me.m)
+                        End Using
                         '//deleting temp source table file 
                         Try
                             Kill(sourceTableFileName)
@@ -224,7 +224,13 @@ Partial Public Class Export
                     End If
             End Select
         Catch ex As Exception
-
+            If throwExceptions Then
+                Throw New ExportToPDFException(ex.Message)
+            Else
+                MessageBox.Show(ex.Message, Constants.strExportToPDFToolkitError, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                ' A partly loaded table is not exported.
+                Me.m = New DataTable
+            End If
         End Try
     End Sub
     Private Sub loadSeparatedTextAsTable()
@@ -243,9 +249,9 @@ Partial Public Class Export
             If firstRow Then
                 Dim str As String = strBuffer
                 nFieldCount = 0
-                ' Columns come only from the first line and are named f0, f1, ... fn. For example,
+                ' Columns come from the first line and are named f0, f1, ... fn. For example,
                 ' "a,b,c" gives f0, f1 and f2. A line with no separator gives the single column
-                ' f0.
+                ' f0. A later line with more fields adds the columns it needs.
                 While True
                     Dim nPos As Integer = InStr(str, Me.DataSeparatorChar)
                     '//the strBuffer contains other separar chars (ex: ,)
@@ -271,12 +277,13 @@ Partial Public Class Export
             nFieldCount = 0
             While True
                 Dim nPos As Integer = InStr(strBuffer, Me.DataSeparatorChar)
+                ' A line with more fields than the columns adds the next one. A line with fewer
+                ' fields leaves the remaining cells empty.
+                If nFieldCount = Me.m.Columns.Count Then Me.m.Columns.Add("f" & nFieldCount, GetType(String))
                 '//the strBuffer contains other separar chars (ex: ,)
                 If nPos > 0 Then
                     strColName = Mid(strBuffer, 1, nPos - 1)
                     strBuffer = Mid(strBuffer, nPos + 1)
-                    ' A line with more fields than the first line throws on the field past the
-                    ' last column. A line with fewer fields leaves the remaining cells empty.
                     r.Item(nFieldCount) = strColName
                 Else
                     'the strBuffer does not contain the separar char
@@ -287,6 +294,7 @@ Partial Public Class Export
             End While
             Me.m.Rows.Add(r)
         End While
+        sr.Close()
     End Sub
 #End Region
 End Class
