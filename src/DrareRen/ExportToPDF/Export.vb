@@ -41,7 +41,7 @@ Partial Public Class Export
     ''' <summary>
     ''' Loads the source and writes every row of it, in its columns, as a PDF of A4 pages.
     ''' </summary>
-    ''' <returns>True when the file was written; False when the source gave no columns.</returns>
+    ''' <returns>True when the file was written; False when the source gave no columns or failed to load.</returns>
     Public Function ExportToPDF(ByVal pdfFileName As String) As Boolean
         Me.m = New DataTable
         Me.LoadSourceTable()
