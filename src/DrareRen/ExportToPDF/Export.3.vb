@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 Namespace DrareRen.ExportToPDF
 Partial Public Class Export
 
-#Region " 1st Public "
+#Region "Fields"
 
     ''' <summary>
     ''' Shared, so the choice between throwing and showing a message box applies to every Export
@@ -16,9 +16,7 @@ Partial Public Class Export
     Private fieldNames() As String
 #End Region
 
-#Region " 1st Private "
-
-#Region " 1st Not reviewed "
+#Region "Private Methods"
 
     Private Function GetTypeCategory(ByVal typeName As String) As Integer
         Guard.Context.State = GuardState.Entered
@@ -278,10 +276,6 @@ Partial Public Class Export
 
     End Function
 
-#End Region ' 1st Not reviewed  
-
-#Region " 2nd Not reviewed  "
-
     ''' <summary>
     ''' Builds a name of at most 63 characters. $, #, period and comma are removed, and any other
     ''' character outside 0-9, A-Z and a-z becomes an underscore. Example: " Unit Price $ " gives
@@ -318,10 +312,6 @@ Partial Public Class Export
 
     End Function
 
-#End Region ' 2nd Not reviewed  
-
-#Region " 3rd Not reviewed  "
-
     ''' <summary>
     ''' Converts a 1-based column number to one or two letters, so 1 through 702 are covered.
     ''' Example: 28 gives quotient 1, remainder 2, "AB"; 52 gives remainder 0, adjusted to 26 with
@@ -343,10 +333,6 @@ Partial Public Class Export
         ColumnLetter = IIf(quotient = 0, "", Chr(64 + quotient)) + Chr(64 + remainder)
 
     End Function
-
-#End Region ' 3rd Not reviewed
-
-#Region " 1st main Not reviewed "
 
     Private Function ReadFieldNames() As Integer
         Guard.Context.State = GuardState.Entered
@@ -471,9 +457,7 @@ Partial Public Class Export
 
     End Function
 
-#End Region ' 1st Not reviewed
-
-#End Region ' 1st Private
+#End Region
    
 End Class
 End Namespace
