@@ -56,7 +56,7 @@ Partial Public Class Export
             Next
 
             If blnSpace = True Then
-                inputFile = ac & ExportConstants.renamedInput
+                inputFile = currentDirectory & ExportConstants.renamedInput
                 Dim strFileContent As String
                 strFileContent = New String(" "c, CInt(FileLen(inputFileName)))
                 Dim intFreefile As Integer
@@ -109,14 +109,14 @@ Partial Public Class Export
         End Try
 
         Try
-            If New FileInfo(ac & ExportConstants.mdbdbb).Exists Then
+            If New FileInfo(currentDirectory & ExportConstants.mdbdbb).Exists Then
                 Try
-                    Kill(ac & ExportConstants.mdb)
+                    Kill(currentDirectory & ExportConstants.mdb)
                 Catch exp0 As Exception
                 End Try
             End If
 
-            Dim dbB As New FileInfo(ab & ExportConstants.Zet)
+            Dim dbB As New FileInfo(appDirectory & ExportConstants.Zet)
             If dbB.Exists = False Then
                 If throwExceptions = True Then
                     Throw New ExportToPDFException(ExportConstants.nomdb)
@@ -126,7 +126,7 @@ Partial Public Class Export
                     Exit Function
                 End If
             End If
-            dbB.CopyTo((ac & ExportConstants.mdbdb), True)
+            dbB.CopyTo((currentDirectory & ExportConstants.mdbdb), True)
         Catch exp As Exception
             If throwExceptions = True Then
                 Throw New ExportToPDFException(exp.Message)
@@ -192,7 +192,7 @@ Partial Public Class Export
             Exit Function
         End Try
 
-        strCatch = ExportConstants.den & ac & ExportConstants.denEnd
+        strCatch = ExportConstants.den & currentDirectory & ExportConstants.denEnd
         cnNew = New OleDbConnection(strCatch)
         cnMDB = New OleDbConnection(StRingNM)
 
@@ -343,7 +343,7 @@ Partial Public Class Export
                     objDB.Cancel()
                 Catch exp4 As OleDbException
                     Try
-                        w = True
+                        fieldNamesSuffixed = True
 
                         strSW = ExportConstants.createA2 & aint2Items(intIndex, 1) & " ("
 

@@ -6,9 +6,7 @@ Imports System.Windows.Forms
 Imports DrareRen.PDFExport
 Namespace DrareRen.ExportToPDF
 Partial Public Class Export
-    Private n As System.Data.DataTable
-    Private r As String
-    Private ab As String
+    Private appDirectory As String
 
     ''' <summary>
     ''' Convert Rich Text file to text and save it in Access table
@@ -183,16 +181,16 @@ Partial Public Class Export
         ' A failed delete is ignored. CopyTo below overwrites with True in any case.
         Try
             'Delete input Access file
-            oFileUnicode = New FileInfo(Me.ac + Utils.strConst19)
+            oFileUnicode = New FileInfo(Me.currentDirectory + Utils.strConst19)
             If oFileUnicode.Exists = True Then
                 Try
-                    Kill(Me.ac + Utils.strConst20)
+                    Kill(Me.currentDirectory + Utils.strConst20)
                 Catch ex As Exception
 
                 End Try
             End If
 
-            oFileTemplate = New FileInfo(Me.ab + Utils.strConst21)
+            oFileTemplate = New FileInfo(Me.appDirectory + Utils.strConst21)
             ' Without the template, no database can be created, so processing stops before any
             ' connection is opened.
             If Not oFileTemplate.Exists Then
@@ -205,7 +203,7 @@ Partial Public Class Export
             End If
 
             'Create temporary Access file
-            oFileTemplate.CopyTo(Me.ac + Utils.strConst22, True)
+            oFileTemplate.CopyTo(Me.currentDirectory + Utils.strConst22, True)
         Catch ex As Exception
             If throwExceptions Then
                 Throw New ExportToPDFException(ex.Message)
@@ -217,7 +215,7 @@ Partial Public Class Export
 
         Try
             'Open connection to Access database
-            sConnString = Utils.strConst9 + Me.ac + Utils.strConst10
+            sConnString = Utils.strConst9 + Me.currentDirectory + Utils.strConst10
             oConn = New OleDbConnection(sConnString)
             oConn.Open()
 

@@ -5,11 +5,8 @@ Imports System.Windows.Forms
 Namespace DrareRen.ExportToPDF
 Partial Public Class Export
 #Region "Private Members"
-    Private Shared j As Boolean
-    Private m As DataTable
-    Private t As Font
-    Private w As Boolean
-    Private ac As String
+    Private fieldNamesSuffixed As Boolean
+    Private currentDirectory As String
     Private headerCount As Integer
 #End Region
 
@@ -33,8 +30,8 @@ Partial Public Class Export
     ''' assembly's folder.
     ''' </summary>
     Public Sub New()
-        Me.ac = Environment.CurrentDirectory & Path.DirectorySeparatorChar
-        Me.ab = Path.GetDirectoryName(GetType(Export).Assembly.Location) & Path.DirectorySeparatorChar
+        Me.currentDirectory = Environment.CurrentDirectory & Path.DirectorySeparatorChar
+        Me.appDirectory = Path.GetDirectoryName(GetType(Export).Assembly.Location) & Path.DirectorySeparatorChar
     End Sub
 
 #Region "Methods"
@@ -43,19 +40,19 @@ Partial Public Class Export
     ''' </summary>
     ''' <returns>True when the file was written; False when the source gave no columns or failed to load.</returns>
     Public Function ExportToPDF(ByVal pdfFileName As String) As Boolean
-        Me.m = New DataTable
+        Me.sourceTable = New DataTable
         Me.LoadSourceTable()
-        If Me.m.Columns.Count = 0 Then Return False
+        If Me.sourceTable.Columns.Count = 0 Then Return False
 
         Const pageWidth As Double = 595, pageHeight As Double = 842, margin As Double = 36
         Dim doc As New PDFexport.PdfDoc
         Dim style As New PDFexport.ColorStat(New PDFexport.FontDef(doc, "Courier"), 9, Color.Black)
         Dim pen As New PDFexport.PenProp(doc, 0.25, Color.Gray, 0, 0)
         ' Courier's characters are all 0.6 of its size wide; one space parts the columns.
-        Dim cellChars As Integer = Math.Max(1, Int((pageWidth - 2 * margin) / (0.6 * style.turk) / Me.m.Columns.Count) - 1)
+        Dim cellChars As Integer = Math.Max(1, Int((pageWidth - 2 * margin) / (0.6 * style.turk) / Me.sourceTable.Columns.Count) - 1)
         Dim page As New PDFexport.Page(doc, pageWidth, pageHeight)
         Dim y As Double = pageHeight - margin
-        For Each row As DataRow In Me.m.Rows
+        For Each row As DataRow In Me.sourceTable.Rows
             If y - style.strokL < margin Then
                 page = New PDFexport.Page(doc, pageWidth, pageHeight)
                 y = pageHeight - margin
@@ -75,7 +72,7 @@ Partial Public Class Export
     ''' <summary>Loading source data in source table.</summary>
     Private Sub LoadSourceTable()
         LicenseModule.Current.ExportPriority = ExportPriorities.Normal
-        Dim sourceTableFileName As String = Me.ac & Constants.SourceTableXlsFileName
+        Dim sourceTableFileName As String = Me.currentDirectory & Constants.SourceTableXlsFileName
 
         Try
             Try
@@ -116,7 +113,7 @@ Partial Public Class Export
                         Exit Sub
                     Else
                         ' The caller's table is used by reference, not copied.
-                        Me.m = Me.DataSourceTable
+                        Me.sourceTable = Me.DataSourceTable
                     End If
                 Case SourceTypes.Excel
                     '//excel file
@@ -134,7 +131,7 @@ Partial Public Class Export
                         End If
                     Else
                         '//reading excel spreadsheet
-                        Me.w = False
+                        Me.fieldNamesSuffixed = False
 
                         If Me.OleDBCreateTable() = False Then
 
@@ -161,8 +158,8 @@ Partial Public Class Export
                         Dim cmd As New OleDb.OleDbCommand(Constants.strSelectSqlPrefix & Replace(Me.SourceTableSheetName, "]", "") & "]", con)
                         cmd.CommandType = CommandType.Text
                         da.SelectCommand = cmd
-                        Me.m = New DataTable
-                        da.Fill(Me.m)
+                        Me.sourceTable = New DataTable
+                        da.Fill(Me.sourceTable)
                     End Using
 
                     '//deleting source table temp file (if exists)
@@ -184,8 +181,8 @@ Partial Public Class Export
                         Dim cmd As New OleDb.OleDbCommand(Constants.strSelectSqlPrefix & Replace(Me.SourceTableSheetName, "]", "") & "]", con)
                         cmd.CommandType = CommandType.Text
                         da.SelectCommand = cmd
-                        Me.m = New DataTable
-                        da.Fill(Me.m)
+                        Me.sourceTable = New DataTable
+                        da.Fill(Me.sourceTable)
                     End Using
                 Case SourceTypes.Word
 
@@ -212,8 +209,8 @@ Partial Public Class Export
                             Dim cmd As New OleDb.OleDbCommand(Constants.strSelectSourceTableCommandText, con)
                             cmd.CommandType = CommandType.Text
                             da.SelectCommand = cmd
-                            Me.m = New DataTable
-                            da.Fill(Me.m)
+                            Me.sourceTable = New DataTable
+                            da.Fill(Me.sourceTable)
                         End Using
                         '//deleting temp source table file 
                         Try
@@ -229,7 +226,7 @@ Partial Public Class Export
             Else
                 MessageBox.Show(ex.Message, Constants.strExportToPDFToolkitError, MessageBoxButtons.OK, MessageBoxIcon.Error)
                 ' A partly loaded table is not exported.
-                Me.m = New DataTable
+                Me.sourceTable = New DataTable
             End If
         End Try
     End Sub
@@ -258,10 +255,10 @@ Partial Public Class Export
                     If nPos > 0 Then
                         strColName = Mid(str, 1, nPos - 1)
                         str = Mid(str, nPos + 1)
-                        Me.m.Columns.Add("f" & nFieldCount, GetType(String))
+                        Me.sourceTable.Columns.Add("f" & nFieldCount, GetType(String))
                     Else
                         'the strBuffer does not contain the separar char
-                        Me.m.Columns.Add("f" & nFieldCount, GetType(String))
+                        Me.sourceTable.Columns.Add("f" & nFieldCount, GetType(String))
                         Exit While
                     End If
                     nFieldCount = nFieldCount + 1
@@ -273,13 +270,13 @@ Partial Public Class Export
             strColName = ""
             ' The first line is split again here, so it is also stored as a data row. Its values
             ' are not used as column names.
-            Dim r As DataRow = Me.m.NewRow
+            Dim r As DataRow = Me.sourceTable.NewRow
             nFieldCount = 0
             While True
                 Dim nPos As Integer = InStr(strBuffer, Me.DataSeparatorChar)
                 ' A line with more fields than the columns adds the next one. A line with fewer
                 ' fields leaves the remaining cells empty.
-                If nFieldCount = Me.m.Columns.Count Then Me.m.Columns.Add("f" & nFieldCount, GetType(String))
+                If nFieldCount = Me.sourceTable.Columns.Count Then Me.sourceTable.Columns.Add("f" & nFieldCount, GetType(String))
                 '//the strBuffer contains other separar chars (ex: ,)
                 If nPos > 0 Then
                     strColName = Mid(strBuffer, 1, nPos - 1)
@@ -292,7 +289,7 @@ Partial Public Class Export
                 End If
                 nFieldCount = nFieldCount + 1
             End While
-            Me.m.Rows.Add(r)
+            Me.sourceTable.Rows.Add(r)
         End While
         sr.Close()
     End Sub
