@@ -3,7 +3,6 @@ Imports System.Drawing
 Imports System.Data
 Imports System.Data.OleDb
 Imports System.Windows.Forms
-Imports DrareRen.PDFExport
 Namespace DrareRen.ExportToPDF
 Partial Public Class Export
     Private appDirectory As String
