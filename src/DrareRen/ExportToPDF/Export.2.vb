@@ -10,21 +10,21 @@ Partial Public Class Export
         ExportState.Current.Mode = ExportDefaults.Mode
 
         Dim strText As String
-        Dim abool() As Boolean
+        Dim ablnRowHasValue() As Boolean
         Dim astrLength(0) As String
-        Dim aint2Types(0, 0) As String
-        Dim adobField(0) As String
+        Dim astr2Types(0, 0) As String
+        Dim astrFieldNames(0) As String
 
-        Dim adoHeaders(0) As String
+        Dim astrRowValues(0) As String
         astrLength = New String(0) {}
-        adobField = New String(0) {}
-        Dim aint2Items(0, 0) As String
-        aint2Types = New String(0, 0) {}
+        astrFieldNames = New String(0) {}
+        Dim astr2Sheets(0, 0) As String
+        astr2Types = New String(0, 0) {}
 
         Dim index As Integer
-        Dim objDB As OleDbCommand
-        Dim cnMDB, cnNew As OleDbConnection
-        Dim strCatch As String
+        Dim cmdSql As OleDbCommand
+        Dim cnInput, cnNew As OleDbConnection
+        Dim strNewConnection As String
         Dim adp As OleDbDataAdapter
         Dim intIndex4 As Integer
         Dim strField, strRecType As String
@@ -32,30 +32,29 @@ Partial Public Class Export
         Dim intIndex2 As Integer
         Dim intIndex3 As Integer
         Dim intCount As Integer
-        Dim fldMe As DataColumn
+        Dim colSchema As DataColumn
         Dim rowData As DataRow
         Dim ds As Object
-        Dim dtYahoo, dtCompany As DataTable
-        Dim strSW, StRingNM As String
-        Dim intTotals As Integer
+        Dim dtTables, dtSchema As DataTable
+        Dim strSql, strInputConnection As String
         Dim strTableName As String
         Dim intType As Integer
 
         Dim inputFile As String = inputFileName
 
-        ReDim abool(0)
+        ReDim ablnRowHasValue(0)
 
-        Dim blnSpace As Boolean
+        Dim blnNameHasSpace As Boolean
         Try
-            blnSpace = False
+            blnNameHasSpace = False
             headerCount = ReadFieldNames()
             For intIndex = 0 To headerCount - 1
-                If blnSpace = False Then
-                    blnSpace = InStr(fieldNames(intIndex), " ", CompareMethod.Binary) > 0
+                If blnNameHasSpace = False Then
+                    blnNameHasSpace = InStr(fieldNames(intIndex), " ", CompareMethod.Binary) > 0
                 End If
             Next
 
-            If blnSpace = True Then
+            If blnNameHasSpace = True Then
                 inputFile = currentDirectory & ExportConstants.renamedInput
                 Dim strFileContent As String
                 strFileContent = New String(" "c, CInt(FileLen(inputFileName)))
@@ -86,18 +85,17 @@ Partial Public Class Export
 
             End If
 
-            intTotals = headerCount
 
-            ReDim aint2Items(intTotals, 4)
-            ReDim aint2Types(intTotals, 254)
+            ReDim astr2Sheets(headerCount, 4)
+            ReDim astr2Types(headerCount, 254)
 
             For intIndex = 1 To headerCount
-                aint2Items(intIndex, 1) = Replace( _
+                astr2Sheets(intIndex, 1) = Replace( _
                                           Replace(Replace(Replace(Replace(Replace(Replace(Replace( _
                                           fieldNames(intIndex - 1), "$", ""), "?", ""), "#", ""), _
                                           "'", ""), "-", "_"), " ", "_"), ".", "_"), "&", ExportConstants.ampersand)
 
-                aint2Items(intIndex, 4) = fieldNames(intIndex - 1) & "$"
+                astr2Sheets(intIndex, 4) = fieldNames(intIndex - 1) & "$"
             Next
 
         Catch ex As Exception
@@ -116,8 +114,8 @@ Partial Public Class Export
                 End Try
             End If
 
-            Dim dbB As New FileInfo(appDirectory & ExportConstants.Zet)
-            If dbB.Exists = False Then
+            Dim fiTemplate As New FileInfo(appDirectory & ExportConstants.Zet)
+            If fiTemplate.Exists = False Then
                 If throwExceptions = True Then
                     Throw New ExportToPDFException(ExportConstants.nomdb)
                 Else
@@ -126,7 +124,7 @@ Partial Public Class Export
                     Exit Function
                 End If
             End If
-            dbB.CopyTo((currentDirectory & ExportConstants.mdbdb), True)
+            fiTemplate.CopyTo((currentDirectory & ExportConstants.mdbdb), True)
         Catch exp As Exception
             If throwExceptions = True Then
                 Throw New ExportToPDFException(exp.Message)
@@ -137,35 +135,35 @@ Partial Public Class Export
             End If
         End Try
 
-        StRingNM = ExportConstants.conString1 & inputFile & ExportConstants.conString2
+        strInputConnection = ExportConstants.conString1 & inputFile & ExportConstants.conString2
         adp = New OleDbDataAdapter
-        cnMDB = New OleDbConnection(StRingNM)
+        cnInput = New OleDbConnection(strInputConnection)
 
-        cnMDB.Open()
-        dtYahoo = cnMDB.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, _
+        cnInput.Open()
+        dtTables = cnInput.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, _
          New Object() {Nothing, Nothing, Nothing, ExportConstants.tct})
         Try
-            For intIndex2 = 0 To intTotals - 1
-                strTableName = aint2Items(intIndex2 + 1, 4)
-                cmdExport = New OleDbCommand(ExportConstants.conTable1 & strTableName & "]", cnMDB)
+            For intIndex2 = 0 To headerCount - 1
+                strTableName = astr2Sheets(intIndex2 + 1, 4)
+                cmdExport = New OleDbCommand(ExportConstants.conTable1 & strTableName & "]", cnInput)
                 cmdExport.CommandType = CommandType.Text
                 adp.TableMappings.Add(ExportConstants.Table1, strTableName)
                 adp.SelectCommand = cmdExport
                 ds = New DataSet(strTableName)
                 adp.Fill(ds)
-                aint2Items(intIndex2 + 1, 2) = ds.Tables(strTableName).Rows.Count
+                astr2Sheets(intIndex2 + 1, 2) = ds.Tables(strTableName).Rows.Count
                 cmdExport.Cancel()
 
-                cmdExport = New OleDbCommand(ExportConstants.conTable3 & strTableName & "]", cnMDB)
+                cmdExport = New OleDbCommand(ExportConstants.conTable3 & strTableName & "]", cnInput)
                 drExport = cmdExport.ExecuteReader
-                dtCompany = drExport.GetSchemaTable
-                aint2Items(intIndex2 + 1, 3) = IIf(dtCompany.Rows.Count > 254, 254, dtCompany.Rows.Count)
+                dtSchema = drExport.GetSchemaTable
+                astr2Sheets(intIndex2 + 1, 3) = IIf(dtSchema.Rows.Count > 254, 254, dtSchema.Rows.Count)
                 intIndex = 0
-                For Each rowData In dtCompany.Rows
-                    For Each fldMe In dtCompany.Columns
-                        If fldMe.ColumnName = ExportConstants.DN Then
-                            aint2Types(intIndex2, intIndex) = _
-                                      Mid(rowData.Item(fldMe).ToString, 8)
+                For Each rowData In dtSchema.Rows
+                    For Each colSchema In dtSchema.Columns
+                        If colSchema.ColumnName = ExportConstants.DN Then
+                            astr2Types(intIndex2, intIndex) = _
+                                      Mid(rowData.Item(colSchema).ToString, 8)
                         End If
                     Next
                     intIndex = intIndex + 1
@@ -176,7 +174,7 @@ Partial Public Class Export
                 cmdExport.Cancel()
                 drExport.Close()
             Next
-            cnMDB.Close()
+            cnInput.Close()
         Catch ex As Exception
             If throwExceptions = True Then Throw New ExportToPDFException(ex.Message)
             If InStr(UCase(ex.Message), ExportConstants.err, CompareMethod.Binary) > 0 Then
@@ -187,49 +185,49 @@ Partial Public Class Export
             adp.Dispose()
             cmdExport.Cancel()
             If drExport IsNot Nothing Then drExport.Close()
-            cnMDB.Close()
+            cnInput.Close()
             OleDBCreateTable = False
             Exit Function
         End Try
 
-        strCatch = ExportConstants.den & currentDirectory & ExportConstants.denEnd
-        cnNew = New OleDbConnection(strCatch)
-        cnMDB = New OleDbConnection(StRingNM)
+        strNewConnection = ExportConstants.den & currentDirectory & ExportConstants.denEnd
+        cnNew = New OleDbConnection(strNewConnection)
+        cnInput = New OleDbConnection(strInputConnection)
 
         Try
-            cnMDB.Open()
+            cnInput.Open()
             cnNew.Open()
-            For intIndex = 1 To intTotals
-                ReDim adoHeaders(aint2Items(intIndex, 2))
-                ReDim astrLength(aint2Items(intIndex, 3))
-                ReDim adobField(aint2Items(intIndex, 3))
-                ReDim abool(aint2Items(intIndex, 2))
+            For intIndex = 1 To headerCount
+                ReDim astrRowValues(astr2Sheets(intIndex, 2))
+                ReDim astrLength(astr2Sheets(intIndex, 3))
+                ReDim astrFieldNames(astr2Sheets(intIndex, 3))
+                ReDim ablnRowHasValue(astr2Sheets(intIndex, 2))
 
                 ' A sheet with no rows has no header row to name its fields either.
-                If allowExcelHeaders = False Or aint2Items(intIndex, 2) = 0 Then
-                    For index = 0 To aint2Items(intIndex, 3) - 1
-                        adobField(index) = "F" & index + 1
+                If allowExcelHeaders = False Or astr2Sheets(intIndex, 2) = 0 Then
+                    For index = 0 To astr2Sheets(intIndex, 3) - 1
+                        astrFieldNames(index) = "F" & index + 1
                     Next
                 End If
 
-                If Not aint2Items(intIndex, 2) = 0 Then
+                If Not astr2Sheets(intIndex, 2) = 0 Then
 
-                    For intIndex2 = 1 To aint2Items(intIndex, 2)
-                        strTableName = aint2Items(intIndex, 4)
+                    For intIndex2 = 1 To astr2Sheets(intIndex, 2)
+                        strTableName = astr2Sheets(intIndex, 4)
                         Try
-                            cmdExport = New OleDbCommand(ExportConstants.selectA & strTableName & "A" & intIndex2 & ":" & ColumnLetter(256) & intIndex2 & "]", cnMDB)
+                            cmdExport = New OleDbCommand(ExportConstants.selectA & strTableName & "A" & intIndex2 & ":" & ColumnLetter(256) & intIndex2 & "]", cnInput)
                             drExport = cmdExport.ExecuteReader
-                            adoHeaders(intIndex2) = ""
-                            abool(intIndex2) = False
+                            astrRowValues(intIndex2) = ""
+                            ablnRowHasValue(intIndex2) = False
                             drExport.Read()
                         Catch ex As Exception
-                            cnMDB.Close()
+                            cnInput.Close()
                             cnNew.Close()
                             If throwExceptions = True Then Throw New ExportToPDFException(ex.Message)
                             OleDBCreateTable = False
                             Exit Function
                         End Try
-                        For intIndex3 = 0 To aint2Items(intIndex, 3) - 1
+                        For intIndex3 = 0 To astr2Sheets(intIndex, 3) - 1
                             Try
                                 If drExport.FieldCount < intIndex3 + 1 Then
                                     strValue = ""
@@ -269,12 +267,12 @@ Partial Public Class Export
                             If intIndex2 = 1 And allowExcelHeaders = True Then
 
                                 If strValue = "" Then
-                                    adobField(intIndex3) = "F" & intIndex3 + 1
+                                    astrFieldNames(intIndex3) = "F" & intIndex3 + 1
                                 Else
-                                    adobField(intIndex3) = ToValidName(strValue.ToString)
-                                    For intCount = 0 To aint2Items(intIndex, 3) - 1
-                                        If (Not intCount = intIndex3) And adobField(intCount) = adobField(intIndex3) Then
-                                            adobField(intIndex3) = adobField(intIndex3) & "_F" & intIndex3 + 1
+                                    astrFieldNames(intIndex3) = ToValidName(strValue.ToString)
+                                    For intCount = 0 To astr2Sheets(intIndex, 3) - 1
+                                        If (Not intCount = intIndex3) And astrFieldNames(intCount) = astrFieldNames(intIndex3) Then
+                                            astrFieldNames(intIndex3) = astrFieldNames(intIndex3) & "_F" & intIndex3 + 1
                                             Exit For
                                         End If
                                     Next
@@ -282,21 +280,21 @@ Partial Public Class Export
                             Else
                                 If strValue <> "" Then
                                     Try
-                                        If aint2Types(intIndex - 1, intIndex3) = "" Then
-                                            aint2Types(intIndex - 1, intIndex3) = ExportConstants.text
+                                        If astr2Types(intIndex - 1, intIndex3) = "" Then
+                                            astr2Types(intIndex - 1, intIndex3) = ExportConstants.text
                                         End If
-                                        If aint2Types(intIndex - 1, intIndex3) = ExportConstants.lng Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.int Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.incr _
-                                        Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.dtc Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.suspenseseq Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.orig_plan_key Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.susp_sub Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.orderno1 Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.qlit Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.longType Then
+                                        If astr2Types(intIndex - 1, intIndex3) = ExportConstants.lng Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.int Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.incr _
+                                        Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.dtc Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.suspenseseq Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.orig_plan_key Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.susp_sub Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.orderno1 Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.qlit Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.longType Then
                                             strText = CLng(strValue)
-                                        ElseIf aint2Types(intIndex - 1, intIndex3) = ExportConstants.dte Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.datetime Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.datet Then
+                                        ElseIf astr2Types(intIndex - 1, intIndex3) = ExportConstants.dte Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.datetime Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.datet Then
                                             strText = CDate(strValue)
-                                        ElseIf aint2Types(intIndex - 1, intIndex3) = ExportConstants.bool Then
+                                        ElseIf astr2Types(intIndex - 1, intIndex3) = ExportConstants.bool Then
                                             strText = CBool(strValue)
                                         Else
                                             strText = strValue.ToString
                                         End If
                                     Catch exp As Exception
-                                        aint2Types(intIndex - 1, intIndex3) = ExportConstants.memo
+                                        astr2Types(intIndex - 1, intIndex3) = ExportConstants.memo
                                     End Try
                                 End If
                                 If Len(strValue) > CInt(astrLength(intIndex3)) Then
@@ -306,9 +304,9 @@ Partial Public Class Export
                                 If strValue = ExportConstants.nullerror Then
                                     strValue = ExportConstants.nullerror1
                                 Else
-                                    abool(intIndex2) = True
+                                    ablnRowHasValue(intIndex2) = True
                                 End If
-                                adoHeaders(intIndex2) = adoHeaders(intIndex2) & ExportConstants.cr & strValue
+                                astrRowValues(intIndex2) = astrRowValues(intIndex2) & ExportConstants.cr & strValue
                             End If
                         Next
                         cmdExport.Cancel()
@@ -316,108 +314,108 @@ Partial Public Class Export
                     Next
                 End If
 
-                strSW = ExportConstants.createA1 & aint2Items(intIndex, 1) & " ("
-                For intIndex3 = 0 To aint2Items(intIndex, 3) - 1
-                    strField = adobField(intIndex3)
+                strSql = ExportConstants.createA1 & astr2Sheets(intIndex, 1) & " ("
+                For intIndex3 = 0 To astr2Sheets(intIndex, 3) - 1
+                    strField = astrFieldNames(intIndex3)
                     astrLength(intIndex3) = IIf(CInt(astrLength(intIndex3)) = 0, "1", astrLength(intIndex3))
 
-                    If aint2Types(intIndex - 1, intIndex3) = ExportConstants.text1 Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.textstring Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.title Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.note_txt Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.object_name Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.tagline Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.taboolean Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.robot Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.chk Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.heading Then
+                    If astr2Types(intIndex - 1, intIndex3) = ExportConstants.text1 Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.textstring Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.title Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.note_txt Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.object_name Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.tagline Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.taboolean Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.robot Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.chk Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.heading Then
                         strRecType = ExportConstants.accessTextT
-                    ElseIf aint2Types(intIndex - 1, intIndex3) = ExportConstants.Numeric Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.count Then
+                    ElseIf astr2Types(intIndex - 1, intIndex3) = ExportConstants.Numeric Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.count Then
                         strRecType = ExportConstants.accessNumericT & Trim(astrLength(intIndex3)) & ")"
-                    ElseIf aint2Types(intIndex - 1, intIndex3) = ExportConstants.memo1 Then
+                    ElseIf astr2Types(intIndex - 1, intIndex3) = ExportConstants.memo1 Then
                         strRecType = ExportConstants.accessMemoT
                     Else
-                        strRecType = aint2Types(intIndex - 1, intIndex3)
+                        strRecType = astr2Types(intIndex - 1, intIndex3)
                     End If
                     If CInt(astrLength(intIndex3)) > 255 Then strRecType = ExportConstants.g
 
-                    strSW = strSW & strField & " " & strRecType & ", "
+                    strSql = strSql & strField & " " & strRecType & ", "
                 Next
 
-                strSW = Mid(strSW, 1, Len(strSW) - 2) & ")"
+                strSql = Mid(strSql, 1, Len(strSql) - 2) & ")"
 
                 Try
-                    objDB = New OleDbCommand(strSW, cnNew)
-                    objDB.ExecuteNonQuery()
-                    objDB.Cancel()
+                    cmdSql = New OleDbCommand(strSql, cnNew)
+                    cmdSql.ExecuteNonQuery()
+                    cmdSql.Cancel()
                 Catch exp4 As OleDbException
                     Try
                         fieldNamesSuffixed = True
 
-                        strSW = ExportConstants.createA2 & aint2Items(intIndex, 1) & " ("
+                        strSql = ExportConstants.createA2 & astr2Sheets(intIndex, 1) & " ("
 
-                        For intIndex3 = 0 To aint2Items(intIndex, 3) - 1
-                            strField = adobField(intIndex3) + IIf(adobField(intIndex3).ToString.Length < 57, _
+                        For intIndex3 = 0 To astr2Sheets(intIndex, 3) - 1
+                            strField = astrFieldNames(intIndex3) + IIf(astrFieldNames(intIndex3).ToString.Length < 57, _
                                                                  ExportConstants.underscoreF, "")
 
                             astrLength(intIndex3) = _
                                 IIf(CInt(astrLength(intIndex3)) = 0, "1", astrLength(intIndex3))
 
-                            If aint2Types(intIndex - 1, intIndex3) = ExportConstants.textstringline Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.textstringlinePG Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.textstringlineNO Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.textstringlineFL Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.textMprint Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.textMprintNO Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.textMprintPG Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.textMprintFL Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.textstringp Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.textstringpNO Then
+                            If astr2Types(intIndex - 1, intIndex3) = ExportConstants.textstringline Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.textstringlinePG Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.textstringlineNO Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.textstringlineFL Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.textMprint Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.textMprintNO Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.textMprintPG Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.textMprintFL Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.textstringp Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.textstringpNO Then
                                 strRecType = ExportConstants.accessmemoLine
-                            ElseIf aint2Types(intIndex - 1, intIndex3) = ExportConstants.NumericAlt Or aint2Types(intIndex - 1, intIndex3) = ExportConstants.prevc Then
+                            ElseIf astr2Types(intIndex - 1, intIndex3) = ExportConstants.NumericAlt Or astr2Types(intIndex - 1, intIndex3) = ExportConstants.prevc Then
                                 strRecType = ExportConstants.numeric_ & Trim(astrLength(intIndex3)) & ")"
-                            ElseIf aint2Types(intIndex - 1, intIndex3) = ExportConstants.memo2 Then
+                            ElseIf astr2Types(intIndex - 1, intIndex3) = ExportConstants.memo2 Then
                                 strRecType = ExportConstants.accessMemoT2
                             Else
-                                strRecType = aint2Types(intIndex - 1, intIndex3)
+                                strRecType = astr2Types(intIndex - 1, intIndex3)
                             End If
 
                             If CInt(astrLength(intIndex3)) > 255 Then strRecType = ExportConstants.j
 
-                            strSW = strSW & strField & " " & strRecType & ", "
+                            strSql = strSql & strField & " " & strRecType & ", "
                         Next
 
-                        strSW = Mid(strSW, 1, Len(strSW) - 2) & ")"
+                        strSql = Mid(strSql, 1, Len(strSql) - 2) & ")"
 
-                        objDB = New OleDbCommand(strSW, cnNew)
-                        objDB.ExecuteNonQuery()
-                        objDB.Cancel()
+                        cmdSql = New OleDbCommand(strSql, cnNew)
+                        cmdSql.ExecuteNonQuery()
+                        cmdSql.Cancel()
                     Catch exp5 As Exception
-                        cnMDB.Close()
+                        cnInput.Close()
                         cnNew.Close()
                         OleDBCreateTable = False
                         Exit Function
                     End Try
                 Catch exp6 As Exception
-                    cnMDB.Close()
+                    cnInput.Close()
                     cnNew.Close()
                     OleDBCreateTable = False
                     Exit Function
                 End Try
-                If Not aint2Items(intIndex, 2) = 0 Then
-                    If abool(aint2Items(intIndex, 2)) = False Then
-                        For intIndex3 = aint2Items(intIndex, 2) To 1 Step -1
-                            If abool(intIndex3) = True Then
-                                aint2Items(intIndex, 2) = intIndex3
+                If Not astr2Sheets(intIndex, 2) = 0 Then
+                    If ablnRowHasValue(astr2Sheets(intIndex, 2)) = False Then
+                        For intIndex3 = astr2Sheets(intIndex, 2) To 1 Step -1
+                            If ablnRowHasValue(intIndex3) = True Then
+                                astr2Sheets(intIndex, 2) = intIndex3
                                 Exit For
                             End If
                         Next
                     End If
-                    For intIndex3 = IIf(allowExcelHeaders = True, 2, 1) To aint2Items(intIndex, 2)
-                        strSW = ExportConstants.insert & aint2Items(intIndex, 1) & ExportConstants.values
+                    For intIndex3 = IIf(allowExcelHeaders = True, 2, 1) To astr2Sheets(intIndex, 2)
+                        strSql = ExportConstants.insert & astr2Sheets(intIndex, 1) & ExportConstants.values
 
-                        For intIndex4 = 1 To aint2Items(intIndex, 3)
-                            index = InStr(adoHeaders(intIndex3), ExportConstants.insert1, CompareMethod.Binary)
+                        For intIndex4 = 1 To astr2Sheets(intIndex, 3)
+                            index = InStr(astrRowValues(intIndex3), ExportConstants.insert1, CompareMethod.Binary)
 
                             If index = 0 Then Exit For
 
-                            intIndex2 = InStr(5, adoHeaders(intIndex3), ExportConstants.insert2, CompareMethod.Binary)
+                            intIndex2 = InStr(5, astrRowValues(intIndex3), ExportConstants.insert2, CompareMethod.Binary)
 
-                            If intIndex2 = 0 Then intIndex2 = Len(adoHeaders(intIndex3)) + 1
-                            strValue = Mid(adoHeaders(intIndex3), index + 5, intIndex2 - index - 5)
-                            adoHeaders(intIndex3) = Mid(adoHeaders(intIndex3), intIndex2)
+                            If intIndex2 = 0 Then intIndex2 = Len(astrRowValues(intIndex3)) + 1
+                            strValue = Mid(astrRowValues(intIndex3), index + 5, intIndex2 - index - 5)
+                            astrRowValues(intIndex3) = Mid(astrRowValues(intIndex3), intIndex2)
 
-                            strSW = strSW & strValue
+                            strSql = strSql & strValue
                         Next
-                        strSW = Mid(strSW, 1, Len(strSW) - 2) & ")"
+                        strSql = Mid(strSql, 1, Len(strSql) - 2) & ")"
                         Try
-                            objDB = New OleDbCommand(strSW, cnNew)
-                            objDB.ExecuteNonQuery()
-                            objDB.Cancel()
+                            cmdSql = New OleDbCommand(strSql, cnNew)
+                            cmdSql.ExecuteNonQuery()
+                            cmdSql.Cancel()
                         Catch exp3 As Exception
-                            cnMDB.Close()
+                            cnInput.Close()
                             cnNew.Close()
                             OleDBCreateTable = False
                             Exit Function
@@ -425,10 +423,10 @@ Partial Public Class Export
                     Next intIndex3
                 End If
             Next intIndex
-            cnMDB.Close()
+            cnInput.Close()
             cnNew.Close()
         Catch exp5 As Exception
-            cnMDB.Close()
+            cnInput.Close()
             cnNew.Close()
             If throwExceptions = True Then Throw New ExportToPDFException(exp5.Message)
             OleDBCreateTable = False

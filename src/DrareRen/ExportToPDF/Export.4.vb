@@ -22,12 +22,12 @@ Partial Public Class Export
         Dim nPos As Long
         Dim nEndPos As Long
         Dim sInStrings As String
-        Dim sResult As String
+        Dim sMarker As String
         Dim bUnicode As Boolean
         Dim sTemp As String
         Dim sCommand As String
         Dim wideStr As String
-        Dim oFileUnicode As System.IO.FileInfo
+        Dim oFileSourceTable As System.IO.FileInfo
         Dim oFileTemplate As System.IO.FileInfo
         Dim oConn As System.Data.OleDb.OleDbConnection
         Dim sConnString As String
@@ -35,7 +35,7 @@ Partial Public Class Export
         'Get table's name
         Dim sTableName As String = Utils.strTableName
 
-        sResult = ""
+        sMarker = ""
 
         Try
             'Get file size
@@ -60,10 +60,10 @@ Partial Public Class Export
 
             bUnicode = False
 
-            ' sResult is still empty here, so the padding gives exactly 92 NUL characters after
+            ' sMarker is still empty here, so the padding gives exactly 92 NUL characters after
             ' the marker. When the marker is found, the body starts at a fixed offset of 95 from
             ' it.
-            nPos = InStr(sInStrings, Utils.strConst1 + Chr(148) + Utils.strConst2 + sResult.PadLeft(92, Chr(0)))
+            nPos = InStr(sInStrings, Utils.strConst1 + Chr(148) + Utils.strConst2 + sMarker.PadLeft(92, Chr(0)))
             If nPos > 0 Then
                 nPos = nPos + 95
                 sTemp = Mid(sInStrings, nPos)
@@ -75,10 +75,10 @@ Partial Public Class Export
                     Return False
                 End If
             Else
-                sResult = ""
+                sMarker = ""
                 ' The first end marker tried is 30 NULs followed by strConst65. The other markers
                 ' below are fallbacks tried strictly in this order, and the first one found wins.
-                sResult = sResult.PadLeft(30, Chr(0)) + Utils.strConst65
+                sMarker = sMarker.PadLeft(30, Chr(0)) + Utils.strConst65
 
                 ' The start is found by trying three markers in priority order. Each has its own
                 ' fixed offset, and only the last one switches to the bUnicode end search.
@@ -118,26 +118,26 @@ Partial Public Class Export
                 Else
                     ' These positions are relative to nPos, so the first match can be used
                     ' directly as the cut length.
-                    nEndPos = InStr(Mid(sInStrings, nPos), sResult)
+                    nEndPos = InStr(Mid(sInStrings, nPos), sMarker)
                     If nEndPos = 0 Then
-                        sResult = ""
-                        sResult = sResult.PadLeft(30, Chr(0)) + Utils.strConst29
-                        nEndPos = InStr(Mid(sInStrings, nPos), sResult)
+                        sMarker = ""
+                        sMarker = sMarker.PadLeft(30, Chr(0)) + Utils.strConst29
+                        nEndPos = InStr(Mid(sInStrings, nPos), sMarker)
 
                         If nEndPos = 0 Then
-                            sResult = ""
-                            sResult = sResult.PadLeft(30, Chr(0)) + Utils.strConst30
-                            nEndPos = InStr(Mid(sInStrings, nPos), sResult)
+                            sMarker = ""
+                            sMarker = sMarker.PadLeft(30, Chr(0)) + Utils.strConst30
+                            nEndPos = InStr(Mid(sInStrings, nPos), sMarker)
 
                             If nEndPos = 0 Then
-                                sResult = ""
-                                sResult = sResult.PadLeft(30, Chr(0)) + Utils.strConst31
-                                nEndPos = InStr(Mid(sInStrings, nPos), sResult)
+                                sMarker = ""
+                                sMarker = sMarker.PadLeft(30, Chr(0)) + Utils.strConst31
+                                nEndPos = InStr(Mid(sInStrings, nPos), sMarker)
 
                                 If nEndPos = 0 Then
-                                    sResult = ""
-                                    sResult = sResult.PadLeft(30, Chr(0)) + Utils.strConst71
-                                    nEndPos = InStr(Mid(sInStrings, nPos), sResult)
+                                    sMarker = ""
+                                    sMarker = sMarker.PadLeft(30, Chr(0)) + Utils.strConst71
+                                    nEndPos = InStr(Mid(sInStrings, nPos), sMarker)
 
                                     If nEndPos = 0 Then
                                         Return False
@@ -180,8 +180,8 @@ Partial Public Class Export
         ' A failed delete is ignored. CopyTo below overwrites with True in any case.
         Try
             'Delete input Access file
-            oFileUnicode = New FileInfo(Me.currentDirectory + Utils.strConst19)
-            If oFileUnicode.Exists = True Then
+            oFileSourceTable = New FileInfo(Me.currentDirectory + Utils.strConst19)
+            If oFileSourceTable.Exists = True Then
                 Try
                     Kill(Me.currentDirectory + Utils.strConst20)
                 Catch ex As Exception
@@ -238,7 +238,7 @@ Partial Public Class Export
                 Return False
             End Try
 
-            Dim nPosParcel As Long
+            Dim nPosParagraph As Long
             Dim nPosString As Long
             Dim nLen As Long
             Dim nLenString As Long
@@ -247,21 +247,21 @@ Partial Public Class Export
             Dim nPos1 As Long
             Dim nCount As Long
 
-            nPosParcel = 1
+            nPosParagraph = 1
 
             Do
                 'Get end of paragraph (the paragraph also include paragraph mark)
-                nPosString = InStr(Mid(sInStrings, nPosParcel), vbLf)
+                nPosString = InStr(Mid(sInStrings, nPosParagraph), vbLf)
                 If nPosString = 0 Then
                     Exit Do
                 End If
                 ' Parsing stops once the position passes the original file length, even if more LF
                 ' characters remain.
-                If nPosParcel + 1 > nFileSize Then
+                If nPosParagraph + 1 > nFileSize Then
                     Exit Do
                 End If
 
-                sInsertString = Replace(Mid(sInStrings, nPosParcel, nPosString - 1), vbLf, "")
+                sInsertString = Replace(Mid(sInStrings, nPosParagraph, nPosString - 1), vbLf, "")
                 nPosTag = InStr(sInsertString, Utils.strConst23)
                 ' The span from strConst23 through one character past the start of strConst24 is
                 ' dropped only when strConst24 comes after the tag. strConst35 is then removed
@@ -338,7 +338,7 @@ Partial Public Class Export
                 End If
 
                 ' The position moves past the LF, so each paragraph is read exactly once.
-                nPosParcel = nPosParcel + nPosString
+                nPosParagraph = nPosParagraph + nPosString
             Loop
 
             oConn.Close()

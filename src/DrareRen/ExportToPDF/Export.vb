@@ -235,7 +235,7 @@ Partial Public Class Export
         Dim sr As New StreamReader(Me.inputFileName)
         Dim strBuffer As String
         Dim firstRow As Boolean = True
-        Dim strColName As String = ""
+        Dim strField As String = ""
         Dim nFieldCount As Integer = 0
         '//reading text file line by line
         strBuffer = ""
@@ -253,7 +253,7 @@ Partial Public Class Export
                     Dim nPos As Integer = InStr(str, Me.DataSeparatorChar)
                     '//the strBuffer contains other separar chars (ex: ,)
                     If nPos > 0 Then
-                        strColName = Mid(str, 1, nPos - 1)
+                        strField = Mid(str, 1, nPos - 1)
                         str = Mid(str, nPos + 1)
                         Me.sourceTable.Columns.Add("f" & nFieldCount, GetType(String))
                     Else
@@ -267,7 +267,7 @@ Partial Public Class Export
             End If
 
             '//proceeding with the other rows
-            strColName = ""
+            strField = ""
             ' The first line is split again here, so it is also stored as a data row. Its values
             ' are not used as column names.
             Dim r As DataRow = Me.sourceTable.NewRow
@@ -279,9 +279,9 @@ Partial Public Class Export
                 If nFieldCount = Me.sourceTable.Columns.Count Then Me.sourceTable.Columns.Add("f" & nFieldCount, GetType(String))
                 '//the strBuffer contains other separar chars (ex: ,)
                 If nPos > 0 Then
-                    strColName = Mid(strBuffer, 1, nPos - 1)
+                    strField = Mid(strBuffer, 1, nPos - 1)
                     strBuffer = Mid(strBuffer, nPos + 1)
-                    r.Item(nFieldCount) = strColName
+                    r.Item(nFieldCount) = strField
                 Else
                     'the strBuffer does not contain the separar char
                     r.Item(nFieldCount) = strBuffer
