@@ -121,7 +121,7 @@ Friend Class ExportConstants
 End Class
 
 ''' <summary>
-''' Values of GetTypeCategory and ReadFieldNames (Export.3.vb).
+''' Values of GetTypeCategory and ReadSheetNames (Export.3.vb).
 ''' </summary>
 Friend Class Literals
     ' OLE DB type names less "DBTYPE_", in the order of GetTypeCategory's categories.

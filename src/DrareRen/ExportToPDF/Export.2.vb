@@ -47,10 +47,10 @@ Partial Public Class Export
         Dim blnNameHasSpace As Boolean
         Try
             blnNameHasSpace = False
-            headerCount = ReadFieldNames()
-            For intIndex = 0 To headerCount - 1
+            sheetCount = ReadSheetNames()
+            For intIndex = 0 To sheetCount - 1
                 If blnNameHasSpace = False Then
-                    blnNameHasSpace = InStr(fieldNames(intIndex), " ", CompareMethod.Binary) > 0
+                    blnNameHasSpace = InStr(sheetNames(intIndex), " ", CompareMethod.Binary) > 0
                 End If
             Next
 
@@ -63,14 +63,14 @@ Partial Public Class Export
                 FileOpen(intFreefile, inputFileName, OpenMode.Binary)
                 FileGet(intFreefile, strFileContent)
                 FileClose(intFreefile)
-                For intIndex = 0 To headerCount - 1
-                    If InStr(fieldNames(intIndex), " ") > 0 Then
+                For intIndex = 0 To sheetCount - 1
+                    If InStr(sheetNames(intIndex), " ") > 0 Then
                         strFileContent = _
                             Replace(strFileContent, _
-                            fieldNames(intIndex), Replace(fieldNames(intIndex), " ", "_"))
+                            sheetNames(intIndex), Replace(sheetNames(intIndex), " ", "_"))
                     End If
-                    fieldNames(intIndex) = _
-                        Replace(fieldNames(intIndex), " ", "_")
+                    sheetNames(intIndex) = _
+                        Replace(sheetNames(intIndex), " ", "_")
                 Next
 
                 Try
@@ -86,16 +86,16 @@ Partial Public Class Export
             End If
 
 
-            ReDim astr2Sheets(headerCount, 4)
-            ReDim astr2Types(headerCount, 254)
+            ReDim astr2Sheets(sheetCount, 4)
+            ReDim astr2Types(sheetCount, 254)
 
-            For intIndex = 1 To headerCount
+            For intIndex = 1 To sheetCount
                 astr2Sheets(intIndex, 1) = Replace( _
                                           Replace(Replace(Replace(Replace(Replace(Replace(Replace( _
-                                          fieldNames(intIndex - 1), "$", ""), "?", ""), "#", ""), _
+                                          sheetNames(intIndex - 1), "$", ""), "?", ""), "#", ""), _
                                           "'", ""), "-", "_"), " ", "_"), ".", "_"), "&", ExportConstants.ampersand)
 
-                astr2Sheets(intIndex, 4) = fieldNames(intIndex - 1) & "$"
+                astr2Sheets(intIndex, 4) = sheetNames(intIndex - 1) & "$"
             Next
 
         Catch ex As Exception
@@ -143,7 +143,7 @@ Partial Public Class Export
         dtTables = cnInput.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, _
          New Object() {Nothing, Nothing, Nothing, ExportConstants.tct})
         Try
-            For intIndex2 = 0 To headerCount - 1
+            For intIndex2 = 0 To sheetCount - 1
                 strTableName = astr2Sheets(intIndex2 + 1, 4)
                 cmdExport = New OleDbCommand(ExportConstants.conTable1 & strTableName & "]", cnInput)
                 cmdExport.CommandType = CommandType.Text
@@ -197,7 +197,7 @@ Partial Public Class Export
         Try
             cnInput.Open()
             cnNew.Open()
-            For intIndex = 1 To headerCount
+            For intIndex = 1 To sheetCount
                 ReDim astrRowValues(astr2Sheets(intIndex, 2))
                 ReDim astrLength(astr2Sheets(intIndex, 3))
                 ReDim astrFieldNames(astr2Sheets(intIndex, 3))

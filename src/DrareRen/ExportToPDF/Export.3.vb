@@ -13,7 +13,7 @@ Partial Public Class Export
 
     Private sourceTable As DataTable
 
-    Private fieldNames() As String
+    Private sheetNames() As String
 #End Region
 
 #Region "Private Methods"
@@ -334,7 +334,7 @@ Partial Public Class Export
 
     End Function
 
-    Private Function ReadFieldNames() As Integer
+    Private Function ReadSheetNames() As Integer
         Guard.Context.State = GuardState.Entered
 
         Try
@@ -392,9 +392,9 @@ Partial Public Class Export
                     text = Trim(Replace(Replace(text, " ", vbLf), Literals.SpaceToken, " "))
                     pos = InStr(text, Literals.ListEnd)
                     If pos > 0 Then text = Mid(text, 1, pos - 1)
-                    ' Sized from the header count, so fieldNames keeps that length; slots past the
+                    ' Sized from the sheet count, so sheetNames keeps that length; slots past the
                     ' returned count stay empty or Nothing. A count of zero gives an empty array.
-                    ReDim fieldNames(count - 1)
+                    ReDim sheetNames(count - 1)
 
                     Dim index As Integer = 0
                     Do
@@ -405,18 +405,18 @@ Partial Public Class Export
                             endPos = InStr(Mid(text, pos + 1), Literals.NameEnd)
 
                             If endPos > 0 Then
-                                fieldNames(index) = Replace(Trim(Mid(text, pos + 1, endPos - 1)), vbLf, " ")
+                                sheetNames(index) = Replace(Trim(Mid(text, pos + 1, endPos - 1)), vbLf, " ")
                                 ' endPos counts from pos + 1, so the remaining text starts at the
                                 ' NameEnd just found.
                                 text = Mid(text, pos + endPos)
 
                             Else
-                                fieldNames(index) = Replace(Trim(Mid(text, pos + 1)), vbLf, " ")
+                                sheetNames(index) = Replace(Trim(Mid(text, pos + 1)), vbLf, " ")
                                 ' The last, unterminated name is discarded when it contains
                                 ' NoNameToken.
-                                If InStr(fieldNames(index), Literals.NoNameToken) > 0 Then
+                                If InStr(sheetNames(index), Literals.NoNameToken) > 0 Then
                                     count = count - 1
-                                    fieldNames(index) = ""
+                                    sheetNames(index) = ""
                                 End If
 
                                 Exit Do
@@ -430,9 +430,9 @@ Partial Public Class Export
 
                         ' Names containing TypeToken are dropped: count shrinks and the same slot
                         ' is reused for the next name.
-                        If InStr(fieldNames(index), Literals.TypeToken) > 0 Then
+                        If InStr(sheetNames(index), Literals.TypeToken) > 0 Then
                             count = count - 1
-                            fieldNames(index) = ""
+                            sheetNames(index) = ""
                         Else
                             index += 1
                         End If
@@ -441,7 +441,7 @@ Partial Public Class Export
             End If
 
             ' Zero is returned both when no header marker is found and after any failure.
-            ReadFieldNames = count
+            ReadSheetNames = count
 
         Catch ex As Exception
             If throwExceptions Then
@@ -451,7 +451,7 @@ Partial Public Class Export
                 MessageBox.Show(ex.Message, Literals.MessageCaption)
             End If
 
-            ReadFieldNames = 0
+            ReadSheetNames = 0
 
         End Try
 

@@ -7,7 +7,7 @@ Partial Public Class Export
 #Region "Private Members"
     Private fieldNamesSuffixed As Boolean
     Private currentDirectory As String
-    Private headerCount As Integer
+    Private sheetCount As Integer
 #End Region
 
 #Region "Settings"
