@@ -16,9 +16,9 @@ Friend Class Constants
 End Class
 
 ''' <summary>
-''' Values of OleDBCreateTable (Export.2.vb), which copies every worksheet of an Excel 97 workbook
-''' into SourceTable.xls, made from the template beside the assembly. The type names are those
-''' of a schema table's DataType less "System.".
+''' Values of OleDBCreateTable (Export.ExcelConversion.vb), which copies every worksheet of an
+''' Excel 97 workbook into SourceTable.xls, made from the template beside the assembly. The type
+''' names are those of a schema table's DataType less "System.".
 ''' </summary>
 Friend Class ExportConstants
     Friend Const Zet As String = "SourceTableTemplate.xls"
@@ -121,7 +121,7 @@ Friend Class ExportConstants
 End Class
 
 ''' <summary>
-''' Values of GetTypeCategory and ReadSheetNames (Export.3.vb).
+''' Values of GetTypeCategory and ReadSheetNames (Export.ExcelHelpers.vb).
 ''' </summary>
 Friend Class Literals
     ' OLE DB type names less "DBTYPE_", in the order of GetTypeCategory's categories.
@@ -238,8 +238,8 @@ Friend Class Literals
 End Class
 
 ''' <summary>
-''' Values of ConvertRichToTextString (Export.4.vb), which copies the text of a Word 97 binary
-''' file into SourceTable.xls, one paragraph (or part of one) a row.
+''' Values of ConvertRichToTextString (Export.WordConversion.vb), which copies the text of a Word
+''' 97 binary file into SourceTable.xls, one paragraph (or part of one) a row.
 ''' </summary>
 Friend Class Utils
     Friend Const strTableName As String = "SourceTable"
