@@ -14,7 +14,7 @@ Namespace PDFexport
     ''' Holds the shared registered instance. It points to itself only on that instance, which is
     ''' what makes the instance read-only.
     ''' </summary>
-    Private reg_color As ColorStat
+    Private registered As ColorStat
     Friend object_Data As Object
 #End Region
 
@@ -36,9 +36,9 @@ Namespace PDFexport
         Contract.Instance.State = ContractState.Active
         ' The registered instance is shared through the document's hash, so changing it would
         ' change every drawing that uses it.
-        If Me Is reg_color Then Throw New PdfException(PdfException.ReadOnlyObject)
+        If Me Is registered Then Throw New PdfException(PdfException.ReadOnlyObject)
         ' Drops the cached lookup so the next registration rebuilds the key from the new values.
-        reg_color = Nothing
+        registered = Nothing
         Me._useStroke = value
       End Set
     End Property
@@ -50,8 +50,8 @@ Namespace PDFexport
       End Get
       Set(ByVal value As Boolean)
         Contract.Instance.State = ContractState.Active
-        If Me Is reg_color Then Throw New PdfException(PdfException.ReadOnlyObject)
-        reg_color = Nothing
+        If Me Is registered Then Throw New PdfException(PdfException.ReadOnlyObject)
+        registered = Nothing
         Me._useFill = value
       End Set
     End Property
@@ -63,8 +63,8 @@ Namespace PDFexport
       End Get
       Set(ByVal value As Color)
         Contract.Instance.State = ContractState.Active
-        If Me Is reg_color Then Throw New PdfException(PdfException.ReadOnlyObject)
-        reg_color = Nothing
+        If Me Is registered Then Throw New PdfException(PdfException.ReadOnlyObject)
+        registered = Nothing
         Me._color = value
       End Set
     End Property
@@ -76,8 +76,8 @@ Namespace PDFexport
       End Get
       Set(ByVal value As FontDef)
         Contract.Instance.State = ContractState.Active
-        If Me Is reg_color Then Throw New PdfException(PdfException.ReadOnlyObject)
-        reg_color = Nothing
+        If Me Is registered Then Throw New PdfException(PdfException.ReadOnlyObject)
+        registered = Nothing
         Me._fontDef = value
       End Set
     End Property
@@ -86,26 +86,26 @@ Namespace PDFexport
     Friend Function GetColorStat_Registered() As ColorStat
       Contract.Instance.State = ContractState.Active
 
-      If reg_color Is Nothing Then
+      If registered Is Nothing Then
         ' Strokes are rounded to three decimals and alpha is ignored, so 1.0004 and 1.0001 with
         ' the same RGB share one entry.
         Dim cid As String = _fontDef.FullName & ";" & stroke.ToString("F3") & ";" & _
             _color.R & "-" & _color.G & "-" & _color.B & ";" & Me._useStroke & ";" & _useFill
 
-        reg_color = CType(_fontDef.PdfDoc.ColorStatHash(cid), ColorStat)
+        registered = CType(_fontDef.PdfDoc.ColorStatHash(cid), ColorStat)
 
-        If reg_color Is Nothing Then
+        If registered Is Nothing Then
           ' Only the key fields are copied; corner and object_Data stay on this instance.
-          reg_color = New ColorStat(_fontDef, turk, _color)
-          reg_color._useStroke = Me._useStroke
-          reg_color._useFill = Me._useFill
+          registered = New ColorStat(_fontDef, turk, _color)
+          registered._useStroke = Me._useStroke
+          registered._useFill = Me._useFill
           ' The self-reference makes the new instance read-only and lets later calls return it
           ' without a lookup.
-          reg_color.reg_color = reg_color
-          _fontDef.PdfDoc.ColorStatHash.Add(cid, reg_color)
+          registered.registered = registered
+          _fontDef.PdfDoc.ColorStatHash.Add(cid, registered)
         End If
       End If
-      Return reg_color
+      Return registered
     End Function
 
     Public ReadOnly Property strokL() As Double
@@ -133,8 +133,8 @@ Namespace PDFexport
       End Get
       Set(ByVal value As Double)
         Contract.Instance.State = ContractState.Active
-        If Me Is reg_color Then Throw New PdfException(PdfException.ReadOnlyObject)
-        reg_color = Nothing
+        If Me Is registered Then Throw New PdfException(PdfException.ReadOnlyObject)
+        registered = Nothing
         stroke = value
       End Set
     End Property

@@ -10,7 +10,7 @@ Namespace PDFexport
       Contract.Instance.State = ContractState.Active
       Me.FullName = fullName
       Me.PdfDoc = doc
-      doc.rg(Me)
+      doc.Register(Me)
     End Sub
   End Class
 End Namespace

@@ -10,7 +10,7 @@ Namespace PDFexport
       Me.PdfDoc = doc
       Me.Mx_x = width
       Me.Mn_y = height
-      doc.rg(Me)
+      doc.Register(Me)
     End Sub
 
     Public Sub Add(ByVal obj As DocObj)

@@ -3,7 +3,7 @@ Imports System.Collections.Generic
 
 Namespace PDFexport
   Public Class PdfDoc
-    Friend ReadOnly Fonter As Fonter
+    Friend ReadOnly Writer As PdfWriter
     Private ReadOnly FontDefs As Hashtable ' Fontdefs by name
 
     Friend ReadOnly ColorStatHash As Hashtable ' ColorStat by key
@@ -19,7 +19,7 @@ Namespace PDFexport
 
     Public Sub New()
       Contract.Instance.State = ContractState.Active
-      Me.Fonter = New Fonter
+      Me.Writer = New PdfWriter
       Me.FontDefs = New Hashtable
       Me.ColorStatHash = New Hashtable
       Me.PenPropHash = New Hashtable
@@ -50,7 +50,7 @@ Namespace PDFexport
       End Get
     End Property
 
-    Friend Sub rg(ByVal fontDef As FontDef)
+    Friend Sub Register(ByVal fontDef As FontDef)
       Contract.Instance.State = ContractState.Active
       ' FullName must be unique because ColorStat keys use it to tell fonts apart.
       If Me.FontDefs.Contains(fontDef.FullName) Then Throw New PdfException("FontDef " & fontDef.FullName & " already exists.")
@@ -58,7 +58,7 @@ Namespace PDFexport
     End Sub
 
 
-    Friend Sub rg(ByVal page As Page)
+    Friend Sub Register(ByVal page As Page)
       Contract.Instance.State = ContractState.Active
       ' Pages are kept in the order they are added. The same page is not checked for and may be
       ' added twice.
@@ -76,7 +76,7 @@ Namespace PDFexport
       ' File.Create overwrites an existing file.
       Dim fs As IO.FileStream = IO.File.Create(aFname)
       Try
-        Me.Fonter.Create(Me, fs)
+        Me.Writer.Create(Me, fs)
       Finally
         ' This runs even when writing fails, but a partly written file stays on disk.
         fs.Close()

@@ -7,7 +7,7 @@ Namespace PDFexport
     Private _color As Color
     Private _penStyle As Integer
     Private _fillStyle As Integer
-    Private _reg_pen As PenProp
+    Private _registered As PenProp
 
     Public Sub New(ByVal doc As PdfDoc, ByVal stroke As Double, ByVal color As Color, ByVal penStyle As Integer, ByVal fillStyle As Integer)
       Contract.Instance.State = ContractState.Active
@@ -27,7 +27,7 @@ Namespace PDFexport
         Contract.Instance.State = ContractState.Active
         _color = value
         ' Clears the cached registration so the next lookup uses the new colour.
-        _reg_pen = Nothing
+        _registered = Nothing
       End Set
     End Property
 
@@ -36,10 +36,10 @@ Namespace PDFexport
         Contract.Instance.State = ContractState.Active
         Return _stroke
       End Get
-      Set(ByVal aKod As Double)
+      Set(ByVal value As Double)
         Contract.Instance.State = ContractState.Active
-        _stroke = aKod
-        _reg_pen = Nothing
+        _stroke = value
+        _registered = Nothing
       End Set
     End Property
 
@@ -48,10 +48,10 @@ Namespace PDFexport
         Contract.Instance.State = ContractState.Active
         Return Me._stroke * 0.35277777777777775
       End Get
-      Set(ByVal aKod As Double)
+      Set(ByVal value As Double)
         Contract.Instance.State = ContractState.Active
         ' Setting through stroke also clears the cache. For example, 1 mm becomes about 2.835 pt.
-        stroke = aKod * 2.8346456692913384
+        stroke = value * 2.8346456692913384
       End Set
     End Property
 
@@ -63,7 +63,7 @@ Namespace PDFexport
       Set(ByVal value As Integer)
         Contract.Instance.State = ContractState.Active
         Me._fillStyle = value
-        Me._reg_pen = Nothing
+        Me._registered = Nothing
       End Set
     End Property
 
@@ -75,7 +75,7 @@ Namespace PDFexport
       Set(ByVal value As Integer)
         Contract.Instance.State = ContractState.Active
         Me._penStyle = value
-        Me._reg_pen = Nothing
+        Me._registered = Nothing
       End Set
     End Property
 
@@ -83,24 +83,24 @@ Namespace PDFexport
     Friend Function GetPenProp_Registered() As PenProp
       Contract.Instance.State = ContractState.Active
 
-      If _reg_pen Is Nothing Then
+      If _registered Is Nothing Then
         ' The stroke is rounded to three decimals and alpha is ignored. Pens matching on these
         ' fields share one entry.
         Dim pid As String = _stroke.ToString("F3") & ";" & _
             _color.R & "-" & _color.G & "-" & _color.B & ";" & _penStyle & "-" & _fillStyle
 
         ' A missing key gives Nothing, which leads to a new pen being created and stored below.
-        _reg_pen = CType(doc.PenPropHash(pid), PenProp)
+        _registered = CType(doc.PenPropHash(pid), PenProp)
 
-        If _reg_pen Is Nothing Then
-          _reg_pen = New PenProp(doc, _stroke, _color, _penStyle, _fillStyle)
+        If _registered Is Nothing Then
+          _registered = New PenProp(doc, _stroke, _color, _penStyle, _fillStyle)
           ' The self-reference lets later calls return the pen at once. Setters here do not reject
           ' changes to a registered pen.
-          _reg_pen._reg_pen = _reg_pen
-          doc.PenPropHash.Add(pid, _reg_pen)
+          _registered._registered = _registered
+          doc.PenPropHash.Add(pid, _registered)
         End If
       End If
-      Return _reg_pen
+      Return _registered
     End Function
   End Class
 End Namespace

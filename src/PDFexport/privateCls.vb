@@ -42,7 +42,7 @@ Public Class ImageData
 
     Friend ReadOnly image As Image
     Friend ReadOnly fiImage As FileInfo
-    Friend xyz As Integer ' object number of the image XObject in the written file
+    Friend objectNumber As Integer ' object number of the image XObject in the written file
 
     Public Sub New(ByVal fileName As String)
         Me.fileName = fileName

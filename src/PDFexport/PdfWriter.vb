@@ -8,7 +8,7 @@ Namespace PDFexport
   ''' Type 1 font for each FontDef, one content stream a page, one image XObject for each
   ''' ImageData, the Info dictionary, the xref table and the trailer. Streams are not filtered.
   ''' </summary>
-  Friend Class Fonter
+  Friend Class PdfWriter
     Private Shared ReadOnly Ansi As Encoding = Encoding.GetEncoding(1252)
     ' Dash patterns by penStyle, numbered as System.Drawing.Drawing2D.DashStyle: solid, dash,
     ' dot, dash-dot, dash-dot-dot.
@@ -29,8 +29,8 @@ Namespace PDFexport
       Next
       resources.Append(" >> /XObject <<")
       For Each img As ImageData In doc.Cache.Values
-        img.xyz = PutImage(img)
-        resources.Append(" /Im" & img.xyz & " " & img.xyz & " 0 R")
+        img.objectNumber = PutImage(img)
+        resources.Append(" /Im" & img.objectNumber & " " & img.objectNumber & " 0 R")
       Next
       objs(res - 1) = Ansi.GetBytes(resources.ToString() & " >> >>")
 
@@ -92,7 +92,7 @@ Namespace PDFexport
         ElseIf TypeOf obj Is DocImage Then
           ' The image space is the unit square, so the matrix scales it to the box.
           Dim place() As String = Box(obj).Split(" "c)
-          sb.Append(place(2) & " 0 0 " & place(3) & " " & place(0) & " " & place(1) & " cm /Im" & CType(obj, DocImage).imageData.xyz & " Do")
+          sb.Append(place(2) & " 0 0 " & place(3) & " " & place(0) & " " & place(1) & " cm /Im" & CType(obj, DocImage).imageData.objectNumber & " Do")
         End If
         sb.Append(" Q" & vbLf)
       Next
