@@ -375,8 +375,8 @@ Partial Public Class Export
                 Dim endPos As Integer = InStr(Mid(content, pos), text)
 
                 If endPos > 0 Then
-                    ' The character twenty positions past the marker start holds the field count,
-                    ' read as its character code; the name text begins right after it.
+                    ' The character twenty positions past the marker start holds the count of
+                    ' names, read as its character code; the name text begins right after it.
                     count = Asc(Mid(content, pos + 20, 1))
                     text = Mid(content, pos + 21, endPos - 21)
 
