@@ -85,7 +85,6 @@ Partial Public Class Export
 
             End If
 
-
             ReDim astr2Sheets(sheetCount, 4)
             ReDim astr2Types(sheetCount, 254)
 
